@@ -1,0 +1,263 @@
+Imports B1_CrystalBox_Tools
+Imports B1_CrystalBox_Tools.B1CrystalBox_Tools
+Imports IXVINOR_ClassLib
+Imports IXVINOR_ClassLib.Objets
+Imports System.Security.Permissions
+
+Partial Public Class frmPlanif
+    Inherits System.Windows.Forms.Form
+
+#Region "Déclaration"
+    Private Enum enRet
+        ok = 1
+        checkError = 2
+        err = 3
+    End Enum
+  
+#End Region
+
+    ' Charger les fichiers.
+    Private Sub LoadFichiersPlanif()
+        Try
+            '--> Charger la Liste des fichiers Crystal.
+            Dim dgvComboColumn As DataGridViewComboBoxColumn
+            dgvComboColumn = CType(dgvSeq.Columns(0), DataGridViewComboBoxColumn)
+            Dim dtFiles As New DataTable
+            Dim sTaskCode As String = ""
+            ' This assumes the selected node is a task (level 0) or a direct child of one, whose
+            ' parent carries the task code. If no node is selected, this throws.
+            If tvTache.SelectedNode.Level = 0 Then
+                sTaskCode = tvTache.SelectedNode.Name.Replace("T", "")
+            Else
+                sTaskCode = tvTache.SelectedNode.Parent.Name.Replace("T", "")
+            End If
+            ' CLng keeps anything but a number out of the SQL text. It throws if the node name,
+            ' once every "T" is removed, is not numeric; the catch then rethrows with the method
+            ' name.
+            dtFiles = ADOTools.QueryToDataTable("SELECT " & Chr(34) & "Code" & Chr(34) & ", " & Chr(34) & "Name" & Chr(34) & " FROM " & Chr(34) & "CRFiles" & Chr(34) & " WHERE " & Chr(34) & "TaskCode" & Chr(34) & " = " & CLng(sTaskCode).ToString, B1CrystalBox_Tools.AdocnParams, "")
+            ' This keeps only the text after the last backslash, e.g. "C:\Rep\Ventes.rpt" becomes
+            ' "Ventes.rpt". A name without a backslash stays as it is.
+            For iFiles As Integer = 0 To dtFiles.Rows.Count - 1
+                ' Suppression du Path.
+                dtFiles.Rows(iFiles).Item("Name") = dtFiles.Rows(iFiles).Item("Name").ToString.Split("\"c)(dtFiles.Rows(iFiles).Item("Name").ToString.Split("\"c).Length - 1)
+            Next
+
+            ' The source is bound after the paths are stripped, so the cell shows the short name
+            ' but still stores Code.
+            dgvComboColumn.DataSource = dtFiles
+            dgvComboColumn.DisplayMember = "Name"
+            dgvComboColumn.ValueMember = "Code"
+        Catch ex As Exception
+            Throw New Exception("LoadFichiersPlanif : " & ex.Message)
+        End Try
+    End Sub
+
+#Region "dgvSeq"
+    ' Event Bouton Export.
+    Private Sub dgvSeq_CellValueChanged(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvSeq.CellValueChanged
+        Try
+            initExportDgvSeq(e.RowIndex, e.ColumnIndex)
+        Catch ex As Exception
+            MsgBox("dgvSeq_CellValueChanged : " & ex.Message)
+        End Try
+    End Sub
+
+    ' Bouton Export sur les lignes.
+    Private Sub initExportDgvSeq(ByVal iRow As Integer, ByVal iCol As Integer)
+        Try
+            ' Header events (row -1) are skipped. Only a change of file in column 0 reloads the
+            ' export list in column 1 of that same row.
+            If iRow >= 0 And iCol = 0 Then
+                Dim cbcDgvExp As DataGridViewComboBoxCell
+                cbcDgvExp = CType(dgvSeq.Rows(iRow).Cells(1), DataGridViewComboBoxCell)
+                Dim dtExp As New DataTable
+                ' Each row's combo cell gets its own export list for its file. An export already
+                ' chosen that is not in the new list can raise DataError.
+                dtExp = ADOTools.QueryToDataTable("SELECT " & Chr(34) & "Code" & Chr(34) & ", " & Chr(34) & "Name" & Chr(34) & " FROM " & Chr(34) & "CRExports" & Chr(34) & " WHERE " & Chr(34) & "CRFileCode" & Chr(34) & " = " & CLng(dgvSeq.Rows(iRow).Cells(0).Value).ToString, B1CrystalBox_Tools.AdocnParams, "")
+                cbcDgvExp.DataSource = dtExp
+                cbcDgvExp.DisplayMember = "Name"
+                cbcDgvExp.ValueMember = "Code"
+            End If
+        Catch ex As Exception
+            Throw New Exception("initExportDgvSeq : " & ex.Message)
+        End Try
+    End Sub
+
+    ' Event pour le traitement d'erreur sur le grid dgvSeq.
+    Private Sub dgvSeq_DataError(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewDataErrorEventArgs) Handles dgvSeq.DataError
+        ' Handling DataError at all stops the grid from showing its default error dialog, even
+        ' though this handler does nothing.
+        Try
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        End Try
+    End Sub
+
+    ' CheckBox pour afficher le grid dgvSeq.
+    Private Sub cbSeq_CheckedChanged(sender As Object, e As System.EventArgs) Handles cbSeq.CheckedChanged
+        If cbSeq.Checked Then
+            dgvSeq.Visible = True
+        Else
+            dgvSeq.Visible = False
+        End If
+    End Sub
+#End Region
+
+    ' Radio Button pour afficher les options d'affichage de HTML.
+    Private Sub rbHTML_CheckedChanged(sender As Object, e As System.EventArgs) Handles rbHTML.CheckedChanged
+        If Me.rbHTML.Checked Then
+            gbSupHTML.Visible = True
+        Else
+            gbSupHTML.Visible = False
+        End If
+    End Sub
+
+    ' CB pour l'activation du TBScriptOnSuccess.
+    Private Sub cbScriptOnSuccess_CheckedChanged(sender As Object, e As EventArgs) Handles cbScriptOnSuccess.CheckedChanged
+        ' Unchecking clears the text, so a disabled box never keeps a script.
+        If cbScriptOnSuccess.Checked Then
+            tbScriptOnSuccess.Enabled = True
+        Else
+            tbScriptOnSuccess.Enabled = False
+            tbScriptOnSuccess.Text = ""
+        End If
+    End Sub
+
+    ' CB pour l'activation du tbScriptOnError.
+    Private Sub cbScriptOnError_CheckedChanged(sender As Object, e As EventArgs) Handles cbScriptOnError.CheckedChanged
+        If cbScriptOnError.Checked Then
+            tbScriptOnError.Enabled = True
+        Else
+            tbScriptOnError.Enabled = False
+            tbScriptOnError.Text = ""
+        End If
+    End Sub
+
+    ' Import d'un carnet d'adresses.
+    Private Sub ImporterUnCarnetDadressesToolStripMenuItem_Click(sender As Object, e As EventArgs)
+        MsgBox("En cours de construction !!!", MsgBoxStyle.Information)
+    End Sub
+
+    ' MaJ du service de relance.
+    Private Sub bParamsService_Click(sender As System.Object, e As System.EventArgs) Handles bParamsService.Click
+        Dim prs As New ADODB.RecordsetClass
+        Dim sQry As String
+        Dim sEmailSupport As String = ""
+        Dim sRet As String
+
+        Try
+            ' If the Config row is missing or unreadable, the error is ignored and the prompt
+            ' starts empty.
+            sEmailSupport = GetStr(ADOTools.QueryToDataTable("SELECT " & Chr(34) & "EmailSupport" & Chr(34) & " FROM " & Chr(34) & "Config" & Chr(34) & " WHERE " & Chr(34) & "Code" & Chr(34) & " = 1", B1CrystalBox_Tools.AdocnParams, "").Rows(0).Item(0), False)
+        Catch ex As Exception
+        End Try
+
+        sRet = Objets.InputBox("Adresse email du support : ", "Paramètres du service", sEmailSupport, False)
+        ' An empty reply leaves Config unchanged.
+        If sRet <> "" Then
+            Dim iCount As Integer = CType(ADOTools.QueryToDataTable("SELECT Count(" & Chr(34) & "Code" & Chr(34) & ") FROM " & Chr(34) & "Config" & Chr(34) & " WHERE " & Chr(34) & "Code" & Chr(34) & " = 1", B1CrystalBox_Tools.AdocnParams, "").Rows(0).Item(0), Integer)
+            ' The UPDATE is used when a row with Code 1 exists; otherwise a row holding only
+            ' EmailSupport is inserted.
+            If iCount = 1 Then
+                sQry = "UPDATE " & Chr(34) & "Config" & Chr(34) & " SET " & Chr(34) & "EmailSupport" & Chr(34) & " = '" & StrClean(sRet, False) & Chr(39)
+            Else
+                sQry = "INSERT INTO " & Chr(34) & "Config" & Chr(34) & "(" & Chr(34) & "EmailSupport" & Chr(34) & ") VALUES('" & StrClean(sRet, False) & "')"
+            End If
+            ' The recordset is opened only to run the UPDATE or INSERT statement.
+            prs.Open(sQry, B1CrystalBox_Tools.AdocnParams, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        End If
+
+    End Sub
+
+
+#Region "Attachments"
+    ' Test pour supprimer les éléments sélectionnés.
+    Private Sub bDel_Click(sender As Object, e As System.EventArgs) Handles bAttachmentDel.Click
+        ' Deletion happens only when exactly one item is selected; several selected items leave
+        ' the list untouched.
+        If Me.lvExpAttachment.SelectedItems.Count = 1 Then
+            Me.lvExpAttachment.Items.Remove(Me.lvExpAttachment.SelectedItems(0))
+        End If
+    End Sub
+
+    ' Afficher dans le Listview les fichiers joints au mail.
+    Private Sub bAdd_Click(sender As System.Object, e As System.EventArgs) Handles bAttachmentAdd.Click
+        If OFD_Attachments.ShowDialog = System.Windows.Forms.DialogResult.OK Then
+            Dim drRow As DataRow = Nothing
+            For Each sAttach As String In OFD_Attachments.FileNames
+                AddAttachmentToListView(lvExpAttachment, sAttach, B1CrystalBox_Tools.enFormManager.B1C)
+            Next
+        End If
+    End Sub
+
+    ' Affichage d'un attachement.
+    Private Sub bConsult_Click(sender As System.Object, e As System.EventArgs) Handles bAttachmentsConsult.Click
+        ConsultAttachment(lvExpAttachment, B1CrystalBox_Tools.enFormManager.B1C)
+    End Sub
+#End Region
+
+    Private Sub cbAttachmentsSQL_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles cbAttachmentsSQL.CheckedChanged
+        'Event pour la gestion graphique des Attachments.
+        Try
+            ' Manual and SQL attachments exclude each other. Turning SQL off clears the query, and
+            ' turning it on clears the manual list.
+            gbAttachmentsManual.Enabled = Not cbAttachmentsSQL.Checked
+            gbAttachmentsSQL.Enabled = cbAttachmentsSQL.Checked
+            If gbAttachmentsSQL.Enabled = False Then
+                tbAttachmentsSQL.Text = ""
+            Else
+                ' Nettoyage du listview.
+                lvExpAttachment.Items.Clear()
+            End If
+        Catch ex As Exception
+            MsgBox("cbAttachmentsSQL_CheckedChanged : " & ex.Message, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    'cbService_ExeInThread
+    Private Sub CheckBox1_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles cbService_ExeInThread.CheckedChanged
+        Dim prs As New ADODB.RecordsetClass
+        ' Every change of Checked, including one made in code, writes to Config at once.
+        Dim iCount As Integer = CType(ADOTools.QueryToDataTable("SELECT Count(" & Chr(34) & "Code" & Chr(34) & ") FROM " & Chr(34) & "Config" & Chr(34) & " WHERE " & Chr(34) & "Code" & Chr(34) & " = 1", B1CrystalBox_Tools.AdocnParams, "").Rows(0).Item(0), Integer)
+        Dim sQry As String = ""
+
+        If iCount = 1 Then
+            ' The flag is stored as 1 or 0.
+            sQry = "UPDATE " & Chr(34) & "Config" & Chr(34) & " SET " & Chr(34) & "ExeInThread" & Chr(34) & " = " + IIf(cbService_ExeInThread.Checked, "1", "0")
+        Else
+            sQry = "INSERT INTO " & Chr(34) & "Config" & Chr(34) & "(" & Chr(34) & "ExeInThread" & Chr(34) & ") VALUES(" + IIf(cbService_ExeInThread.Checked, "1", "0") + ")"
+        End If
+        prs.Open(sQry, B1CrystalBox_Tools.AdocnParams, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+
+    End Sub
+
+End Class
+
+''' <summary>
+''' This orders tree nodes by the first letter of Name, then by Text.
+''' </summary>
+Public Class MyTreeViewNodeSorter
+    Implements IComparer
+
+    Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements System.Collections.IComparer.Compare
+        ' Parameters (TreeNode).
+        Dim tx As TreeNode = CType(x, TreeNode)
+        Dim ty As TreeNode = CType(y, TreeNode)
+
+        ' A "P" node sorts before a node with another letter. A "T", "F" or "E" node sorts after
+        ' one. Nodes with the same letter, an unlisted letter or an empty Name fall through to the
+        ' text compare.
+        Select Case Left(tx.Name, 1)
+            Case "T" ' Tache
+                If Left(ty.Name, 1) <> "T" Then Return 1 ' Tache...
+            Case "P" ' plan...
+                If Left(ty.Name, 1) <> "P" Then Return -1 ' planification
+            Case "F" ' Fichier...
+                If Left(ty.Name, 1) <> "F" Then Return 1 ' fichiers
+            Case "E" ' Export
+                If Left(ty.Name, 1) <> "E" Then Return 1 ' export
+        End Select
+        ' This comparison is culture-sensitive and is applied to the visible Text, not to Name.
+        Return String.Compare(tx.Text, ty.Text)
+    End Function
+End Class
