@@ -1,0 +1,25 @@
+#!/usr/bin/env bash
+# Stand-in for the SAP HANA database server: a throwaway PostgreSQL cluster on 127.0.0.1.
+# Usage: stubs/pg.sh start | stop.  Port from B1_PGPORT (default 54329), data in B1_PGDATA.
+# The role and database "b1" (password "b1") hold the parameter schema and the company schemas.
+set -e
+PORT=${B1_PGPORT:-54329}
+DATA=${B1_PGDATA:-/tmp/b1pg}
+BIN=$(ls -d /usr/lib/postgresql/*/bin | sort -V | tail -1)
+RUN="runuser -u postgres --"
+[ "$(id -u)" = 0 ] || RUN=""
+case "$1" in
+  start)
+    if [ ! -f "$DATA/PG_VERSION" ]; then
+      mkdir -p "$DATA"; [ -n "$RUN" ] && chown postgres "$DATA"
+      $RUN "$BIN/initdb" -D "$DATA" -A trust -U postgres -E UTF8 --locale=C.UTF-8 >/dev/null
+    fi
+    $RUN "$BIN/pg_ctl" -D "$DATA" -o "-p $PORT -k /tmp -c listen_addresses=127.0.0.1" -l "$DATA.log" -w start >/dev/null
+    psql -h 127.0.0.1 -p "$PORT" -U postgres -qtAc "SELECT 1 FROM pg_roles WHERE rolname='b1'" | grep -q 1 ||
+      psql -h 127.0.0.1 -p "$PORT" -U postgres -q -c "CREATE ROLE b1 LOGIN SUPERUSER PASSWORD 'b1'" \
+        -c "CREATE ROLE root LOGIN SUPERUSER" -c "CREATE DATABASE b1 OWNER b1"
+    echo "PostgreSQL on 127.0.0.1:$PORT" ;;
+  stop)
+    $RUN "$BIN/pg_ctl" -D "$DATA" -m fast stop >/dev/null || true ;;
+  *) echo "usage: $0 start|stop"; exit 2 ;;
+esac
