@@ -14,6 +14,7 @@ case "$1" in
       mkdir -p "$DATA"; [ -n "$RUN" ] && chown postgres "$DATA"
       $RUN "$BIN/initdb" -D "$DATA" -A trust -U postgres -E UTF8 --locale=C.UTF-8 >/dev/null
     fi
+    $RUN "$BIN/pg_ctl" -D "$DATA" status >/dev/null 2>&1 ||
     $RUN "$BIN/pg_ctl" -D "$DATA" -o "-p $PORT -k /tmp -c listen_addresses=127.0.0.1" -l "$DATA.log" -w start >/dev/null
     psql -h 127.0.0.1 -p "$PORT" -U postgres -qtAc "SELECT 1 FROM pg_roles WHERE rolname='b1'" | grep -q 1 ||
       psql -h 127.0.0.1 -p "$PORT" -U postgres -q -c "CREATE ROLE b1 LOGIN SUPERUSER PASSWORD 'b1'" \
