@@ -48,7 +48,7 @@ Public Class frmMenuPrincipal
                 strSQL &= """Login"" = '" & StrClean(oParams.Mail_LoginSMTP, False) & "', "
                 ' The password goes through StrCrypt and then StrClean, the same as in the INSERT
                 ' branch, so both paths store it alike.
-                strSQL &= """Password"" = '" & StrClean(StrCrypt(oParams.Mail_PasswordSMTP("ENCRYPTION_KEY_PLACEHOLDER"), "ENCRYPTION_KEY_PLACEHOLDER"), False) & "', "
+                strSQL &= """Password"" = '" & StrClean(StrCrypt(oParams.Mail_PasswordSMTP(B1_CrystalBox_Tools.B1CrystalBox_Tools.K), B1_CrystalBox_Tools.B1CrystalBox_Tools.K), False) & "', "
                 strSQL &= """Sender"" = '" & StrClean(oParams.Mail_Expediteur, False) & "'"
                 strSQL &= " WHERE ""Code"" = 1"
             Else
@@ -57,7 +57,7 @@ Public Class frmMenuPrincipal
                     "" & IIf(oParams.Mail_UseSSL = True, "1", "0") & ", " & _
                     "" & IIf(oParams.Mail_AuthSMTP = True, "1", "0") & ", " & _
                     "'" & StrClean(oParams.Mail_LoginSMTP, False) & "', " & _
-                    "'" & StrClean(StrCrypt(oParams.Mail_PasswordSMTP("ENCRYPTION_KEY_PLACEHOLDER"), "ENCRYPTION_KEY_PLACEHOLDER"), False) & "', " & _
+                    "'" & StrClean(StrCrypt(oParams.Mail_PasswordSMTP(B1_CrystalBox_Tools.B1CrystalBox_Tools.K), B1_CrystalBox_Tools.B1CrystalBox_Tools.K), False) & "', " & _
                     "'" & StrClean(oParams.Mail_Expediteur, False) & "')"
             End If
 
@@ -84,10 +84,10 @@ Public Class frmMenuPrincipal
                 GlobalSaveSetting("B1-CrystalBox", "Last", "FileName", OpenFileDialog1.FileName, Nothing)
 
                 'Ouverture d'un nouveau CRV singleton
-                CrystalBox_Viewer.Init(CrystalBox_Viewer.enRunMode.rnmStandalone, False)
+                CrystalBox_Viewer.Init(CrystalBox_Viewer.enRunMode.ModeApplication, False)
                 ' The viewer is set to standalone mode before each preview, and only an expError
                 ' result shows LastErrorString.
-                If CrystalBox_Viewer.DoPreview(OpenFileDialog1.FileName, "") = CrystalBox_Viewer.enExportStatut.expError Then
+                If CrystalBox_Viewer.DoPreview(OpenFileDialog1.FileName, "") = CrystalBox_Viewer.enExportStatut.FAILED Then
                     MsgBox(CrystalBox_Viewer.LastErrorString)
                 End If
             End If
@@ -133,14 +133,14 @@ Public Class frmMenuPrincipal
         If Not B1_CrystalBox_Tools.modMaster.Initialized Then
             ' Only OK reveals the menu. EcranParam leaves it hidden, and Abort stops the process
             ' at once with End, so no Close or FormClosing runs.
-            Select Case B1_CrystalBox_Tools.modMaster.main("", CrystalBox_Viewer.enRunMode.rnmService)
-                Case B1_CrystalBox_Tools.modMaster.enRetourMain.OK 'Initialisation OK
+            Select Case B1_CrystalBox_Tools.modMaster.main("", CrystalBox_Viewer.enRunMode.ModeAuto)
+                Case B1_CrystalBox_Tools.modMaster.enRetourMain.NeedFrmMaster 'Initialisation OK
                     'on réaffiche l'icône dans la barre de tâche.
                     Me.Visible = True
                     ShowIcon = True
                     ShowInTaskbar = True
-                Case B1_CrystalBox_Tools.modMaster.enRetourMain.EcranParam 'Initialisation OK mais pb param comptables
-                Case B1_CrystalBox_Tools.modMaster.enRetourMain.Abort 'Problème d'init
+                Case B1_CrystalBox_Tools.modMaster.enRetourMain.DontNeedFrmMaster 'Initialisation OK mais pb param comptables
+                Case B1_CrystalBox_Tools.modMaster.enRetourMain.NeedToStopApp 'Problème d'init
                     End 'Quitter définitivement l’applicaiton.
             End Select
         End If

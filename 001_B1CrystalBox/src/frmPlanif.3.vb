@@ -1,6 +1,7 @@
 Imports System.IO
 Imports Microsoft.Win32
 Imports IXVINOR_ClassLib
+Imports IXVINOR_ClassLib.Objets
 Imports IXVINOR_GeneralServiceSettings
 Imports B1_CrystalBox_Tools
 Imports B1_CrystalBox_Tools.B1CrystalBox_Tools
@@ -38,7 +39,7 @@ Partial Public Class frmPlanif
                                        CInt(IIf(CBool(GlobalGetSetting("B1-CrystalBox", "Params", "cUseSSL", False)), 1, 0)),
                                        CInt(IIf(CBool(GlobalGetSetting("B1-CrystalBox", "Params", "cSMTPAuth", False)), 1, 0)),
                                        CStr(GlobalGetSetting("B1-CrystalBox", "Params", "tLoginSMTP", "")),
-                                       CStr(GlobalGetSetting("B1-CrystalBox", "Params", "tPasswordSMTP", StrCrypt("", "CRYPT_KEY_PLACEHOLDER"))),
+                                       CStr(GlobalGetSetting("B1-CrystalBox", "Params", "tPasswordSMTP", StrCrypt("", K))),
                                        CStr(GlobalGetSetting("B1-CrystalBox", "Params", "tExpediteur", "CrystalBox@mail.example"))}
 
             ' The count recordset is closed before the command runs on the same connection.
@@ -78,7 +79,7 @@ Partial Public Class frmPlanif
             loadPrinter()
             loadCnx()
             'Chargement des emails externes
-            LoadExternalEmail(-1, dgvemail, AdocnParams, enFormManager.Planif)
+            LoadExternalEmail(-1, dgvemail, AdocnParams, enFormManager.Win)
             refreshTree()
             cbService_ExeInThread.Checked = IsExeInThread()
             ' The task panel fills the form below the menu with a 35 px margin. For example, a 600
@@ -121,7 +122,7 @@ Partial Public Class frmPlanif
 
     Private Sub loadPrinter()
         Try
-            cbPrinter_DropDown(cbPrinter, enFormManager.Planif)
+            cbPrinter_DropDown(cbPrinter, enFormManager.Win)
 
         Catch ex As Exception
             MsgBox("LoadPrinter : " + ex.Message + vbCrLf + ex.StackTrace)
@@ -132,7 +133,7 @@ Partial Public Class frmPlanif
         Try
             Dim lRec As New ADODB.Recordset
             'Enregistrement des emails externes
-            SaveExternalEmail(-1, dgvemail, AdocnParams, enFormManager.Planif)
+            SaveExternalEmail(-1, dgvemail, AdocnParams, enFormManager.Win)
         Catch ex As Exception
             MsgBox("AddEmail : " + ex.Message + vbCrLf + ex.StackTrace)
         End Try
@@ -142,7 +143,7 @@ Partial Public Class frmPlanif
             Dim dt As New ADODB.Recordset
             ' Errors while saving SAP users are ignored. The confirmation below is shown even if
             ' either save failed.
-            SaveExternalEmail(0, dgvUsersSAP, AdocnParams, enFormManager.Planif)
+            SaveExternalEmail(0, dgvUsersSAP, AdocnParams, enFormManager.Win)
         Catch
         End Try
 
@@ -224,7 +225,7 @@ Partial Public Class frmPlanif
                                 lFile.Path = tbCRFile.Text
                                 ' The report file must exist when it is saved. Otherwise nothing
                                 ' is written.
-                                If Not File.Exists(lFile.Path) Then
+                                If Not IO.File.Exists(lFile.Path) Then
                                     MsgBox("Veuillez renseigner un chemin de fichier valide.", MsgBoxStyle.Critical)
                                     tbCRFile.BackColor = Color.Red
                                     jetonEnCours = False
@@ -276,7 +277,7 @@ Partial Public Class frmPlanif
                                 Dim lFile As New clsFileRPT(tvTache.SelectedNode.Name.Replace("F", ""), AdocnParams, enExecMode.Write)
                                 lFile.Load()
                                 lFile.Path = tbCRFile.Text
-                                If Not File.Exists(lFile.Path) Then
+                                If Not IO.File.Exists(lFile.Path) Then
                                     MsgBox("Veuillez renseigner un chemin de fichier valide.", MsgBoxStyle.Critical)
                                     tbCRFile.BackColor = Color.Red
                                     jetonEnCours = False
@@ -350,14 +351,14 @@ Partial Public Class frmPlanif
                     pPlanif.Value1 = -1
                     Select Case cbEachMode.SelectedItem
                         Case "Une fois"
-                            pPlanif.EachMode = clsPlanif.enPlanifEachMode.Once
+                            pPlanif.EachMode = clsPlanif.enPlanifEachMode.OneShot
                             ' A one-time date is stored in Value2 as text in dd/MM/yyyy form, for
                             ' example "05/03/2024". Monthly mode reuses Value2 for the day number.
                             pPlanif.Value2 = dtpOneShot.Value.ToString("dd/MM/yyyy")
                         Case "Chaque jour"
-                            pPlanif.EachMode = clsPlanif.enPlanifEachMode.Daily
+                            pPlanif.EachMode = clsPlanif.enPlanifEachMode.Day
                         Case "Chaque semaine"
-                            pPlanif.EachMode = clsPlanif.enPlanifEachMode.Weekly
+                            pPlanif.EachMode = clsPlanif.enPlanifEachMode.Week
                             If cbLundi.Checked Or cbMardi.Checked Or cbMercredi.Checked Or cbJeudi.Checked Or cbVendredi.Checked Or cbSamedi.Checked Or cbDimanche.Checked Then
                                 pPlanif.Monday = cbLundi.Checked
                                 pPlanif.Tuesday = cbMardi.Checked
@@ -373,7 +374,7 @@ Partial Public Class frmPlanif
                                 Return enRet.checkError
                             End If
                         Case "Chaque mois"
-                            pPlanif.EachMode = clsPlanif.enPlanifEachMode.Monthly
+                            pPlanif.EachMode = clsPlanif.enPlanifEachMode.Month
                             If cbValue2.Text <> "" Then
                                 pPlanif.Value2 = cbValue2.Text
                                 cbValue2.BackColor = lColorDefault

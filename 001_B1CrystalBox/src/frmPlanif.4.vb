@@ -31,14 +31,14 @@ Partial Public Class frmPlanif
     ParamsRPT = New B1_CrystalBox_Tools.clsParamsRPT(pExport.Code, B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams)
     ' The parameter, receiver and attachment lists are built with pExport.Code, so the code must
     ' be set on pExport before this function is called.
-    B1_CrystalBox_Tools.B1CrystalBox_Tools.ParamsRPTToClsParams(Me.dgvParams, ParamsRPT, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.ftLinked)
+    B1_CrystalBox_Tools.B1CrystalBox_Tools.ParamsRPTToClsParams(Me.dgvParams, ParamsRPT, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.Win)
     pExport.ParamsRPT = ParamsRPT
     pExport.ParamsRPTSQL = Me.tbParamsSQL.Text
 
     ' Gestion des destinataires SAP
     Receivers = New B1_CrystalBox_Tools.clsReceivers(pExport.Code, B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams)
-    B1_CrystalBox_Tools.B1CrystalBox_Tools.UsersSAPToClsReceivers(Me.dgvUsersSAP, Receivers, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.ftLinked)
-    B1_CrystalBox_Tools.B1CrystalBox_Tools.ExternalEmailsToClsReceivers(Me.dgvemail, Receivers, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.ftLinked)
+    B1_CrystalBox_Tools.B1CrystalBox_Tools.UsersSAPToClsReceivers(Me.dgvUsersSAP, Receivers, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.Win)
+    B1_CrystalBox_Tools.B1CrystalBox_Tools.ExternalEmailsToClsReceivers(Me.dgvemail, Receivers, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.Win)
     pExport.Receivers = Receivers
     pExport.EmailSQL = Me.tbEmailsSQL.Text
     pExport.Emailer = Me.tbMailExp.Text
@@ -95,7 +95,7 @@ Partial Public Class frmPlanif
 
     ' Gestion des pieces jointes
     Attachments = New B1_CrystalBox_Tools.clsAttachments(pExport.Code, B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams)
-    B1_CrystalBox_Tools.B1CrystalBox_Tools.AttachmentsToClsAttachments(Me.lvExpAttachment, Attachments, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.ftLinked)
+    B1_CrystalBox_Tools.B1CrystalBox_Tools.AttachmentsToClsAttachments(Me.lvExpAttachment, Attachments, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.Win)
     pExport.Attachments = Attachments
     pExport.AttachmentsSQL = Me.tbAttachmentsSQL.Text
 
@@ -120,7 +120,7 @@ Partial Public Class frmPlanif
         Select Case Me.tvTache.SelectedNode.Level
           Case 0
             ' SUPPRESSION D'UNE TACHE
-            task = New B1_CrystalBox_Tools.clsTask(Me.tvTache.SelectedNode.Name.Replace("T", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, MG2S_ClassLib.Objets.enExecMode.Manuel)
+            task = New B1_CrystalBox_Tools.clsTask(Me.tvTache.SelectedNode.Name.Replace("T", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, IXVINOR_ClassLib.Objets.enExecMode.Manuel)
             task.Remove()
             Me.tbTasksName.Text = ""
 
@@ -128,13 +128,13 @@ Partial Public Class frmPlanif
             ' SUPPRESSION D'UNE PLANIFICATION
             If (Me.tvTache.SelectedNode.ImageIndex = 1) Then
               ' C'est une planification de la tache
-              Planif = New B1_CrystalBox_Tools.clsPlanif(Me.tvTache.SelectedNode.Name.Replace("P", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, MG2S_ClassLib.Objets.enExecMode.Manuel)
+              Planif = New B1_CrystalBox_Tools.clsPlanif(Me.tvTache.SelectedNode.Name.Replace("P", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, IXVINOR_ClassLib.Objets.enExecMode.Manuel)
               Planif.Remove()
 
               Me.initPlannif()
             Else
               ' C'est un fichier RPT
-              filerpt = New B1_CrystalBox_Tools.clsFileRPT(Me.tvTache.SelectedNode.Name.Replace("F", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, MG2S_ClassLib.Objets.enExecMode.Manuel)
+              filerpt = New B1_CrystalBox_Tools.clsFileRPT(Me.tvTache.SelectedNode.Name.Replace("F", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, IXVINOR_ClassLib.Objets.enExecMode.Manuel)
               filerpt.Remove()
 
               Me.initFichier()
@@ -142,7 +142,7 @@ Partial Public Class frmPlanif
 
           Case 2
             ' SUPPRESSION D'UN EXPORT
-            exportItem = New B1_CrystalBox_Tools.clsExport(Me.tvTache.SelectedNode.Name.Replace("E", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, MG2S_ClassLib.Objets.enExecMode.Manuel)
+            exportItem = New B1_CrystalBox_Tools.clsExport(Me.tvTache.SelectedNode.Name.Replace("E", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, IXVINOR_ClassLib.Objets.enExecMode.Manuel)
             exportItem.Remove()
 
             Me.initExport()
@@ -176,7 +176,7 @@ Partial Public Class frmPlanif
         Select Case Me.tvTache.SelectedNode.Level
           Case 0
             ' DUPLICATA D'UNE TACHE
-            task = New B1_CrystalBox_Tools.clsTask(Me.tvTache.SelectedNode.Name.Replace("T", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, MG2S_ClassLib.Objets.enExecMode.Manuel)
+            task = New B1_CrystalBox_Tools.clsTask(Me.tvTache.SelectedNode.Name.Replace("T", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, IXVINOR_ClassLib.Objets.enExecMode.Manuel)
             Code = "T" & B1_CrystalBox_Tools.B1CrystalBox_Tools.DuplicationTask(task, B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams).ToString
             Me.refreshTree()
             ' Nodes.Item looks up the key among root nodes only, which fits a task copy. If the
@@ -191,13 +191,13 @@ Partial Public Class frmPlanif
             ' DUPLICATA D'UNE PLANIFICATION
             If (Me.tvTache.SelectedNode.ImageIndex = 1) Then
               ' C'est une planification de la tache
-              Planif = New B1_CrystalBox_Tools.clsPlanif(Me.tvTache.SelectedNode.Name.Replace("P", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, MG2S_ClassLib.Objets.enExecMode.Manuel)
+              Planif = New B1_CrystalBox_Tools.clsPlanif(Me.tvTache.SelectedNode.Name.Replace("P", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, IXVINOR_ClassLib.Objets.enExecMode.Manuel)
               Code = "P" & B1_CrystalBox_Tools.B1CrystalBox_Tools.DuplicationPlanification(Planif, B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, "").ToString
               Me.refreshTree()
               Me.tvTache.SelectedNode = getLastPlanifNode(CodeParent)
             Else
               ' C'est un fichier RPT
-              CRFile = New B1_CrystalBox_Tools.clsFileRPT(Me.tvTache.SelectedNode.Name.Replace("F", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, MG2S_ClassLib.Objets.enExecMode.Manuel)
+              CRFile = New B1_CrystalBox_Tools.clsFileRPT(Me.tvTache.SelectedNode.Name.Replace("F", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, IXVINOR_ClassLib.Objets.enExecMode.Manuel)
               Code = "F" & B1_CrystalBox_Tools.B1CrystalBox_Tools.DuplicationFileRPT(CRFile, B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, "").ToString
               Me.refreshTree()
               Me.tvTache.SelectedNode = getLastCRFileNode(CodeParent)
@@ -205,7 +205,7 @@ Partial Public Class frmPlanif
 
           Case 2
             ' DUPLICATA D'UN EXPORT
-            Export = New B1_CrystalBox_Tools.clsExport(Me.tvTache.SelectedNode.Name.Replace("E", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, MG2S_ClassLib.Objets.enExecMode.Manuel)
+            Export = New B1_CrystalBox_Tools.clsExport(Me.tvTache.SelectedNode.Name.Replace("E", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, IXVINOR_ClassLib.Objets.enExecMode.Manuel)
             Code = "E" & B1_CrystalBox_Tools.B1CrystalBox_Tools.DuplicationExport(Export, B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, "").ToString
 
             ' The export's grandparent is the task and its parent is the report file. Both codes
@@ -246,7 +246,7 @@ Partial Public Class frmPlanif
       Select Case tvTache.SelectedNode.Level
         Case 0
           ' EXECUTION D'UNE TACHE
-          Task = New B1_CrystalBox_Tools.clsTask(Me.tvTache.SelectedNode.Name.Replace("T", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, MG2S_ClassLib.Objets.enExecMode.Manuel)
+          Task = New B1_CrystalBox_Tools.clsTask(Me.tvTache.SelectedNode.Name.Replace("T", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, IXVINOR_ClassLib.Objets.enExecMode.Manuel)
           ' Load is called before Execute, just as selectedTache calls Load before reading Name
           ' and TimeOut.
           Task.Load()
@@ -258,13 +258,13 @@ Partial Public Class frmPlanif
           ' EXECUTION D'UNE PLANIFICATION
           If (Me.tvTache.SelectedNode.ImageIndex = 1) Then
             ' C'est une planification de la tache
-            Planif = New B1_CrystalBox_Tools.clsPlanif(Me.tvTache.SelectedNode.Name.Replace("P", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, MG2S_ClassLib.Objets.enExecMode.Manuel)
+            Planif = New B1_CrystalBox_Tools.clsPlanif(Me.tvTache.SelectedNode.Name.Replace("P", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, IXVINOR_ClassLib.Objets.enExecMode.Manuel)
             Planif.Load()
 
             Planif.Execute()
             MsgBox("Exécution terminée", MsgBoxStyle.OkOnly, "Export CrystalBox")
           Else
-            CrFile = New B1_CrystalBox_Tools.clsFileRPT(Me.tvTache.SelectedNode.Name.Replace("F", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, MG2S_ClassLib.Objets.enExecMode.Manuel)
+            CrFile = New B1_CrystalBox_Tools.clsFileRPT(Me.tvTache.SelectedNode.Name.Replace("F", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, IXVINOR_ClassLib.Objets.enExecMode.Manuel)
             CrFile.Load()
 
             CrFile.Execute()
@@ -273,7 +273,7 @@ Partial Public Class frmPlanif
 
         Case 2
           ' EXECUTION D'UN EXPORT
-          Export = New B1_CrystalBox_Tools.clsExport(Me.tvTache.SelectedNode.Name.Replace("E", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, MG2S_ClassLib.Objets.enExecMode.Manuel)
+          Export = New B1_CrystalBox_Tools.clsExport(Me.tvTache.SelectedNode.Name.Replace("E", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, IXVINOR_ClassLib.Objets.enExecMode.Manuel)
           Export.Load()
 
           Export.Execute()
@@ -289,7 +289,7 @@ Partial Public Class frmPlanif
     Try
       Select Case Me.tvTache.SelectedNode.Level
         Case 0
-          task = New B1_CrystalBox_Tools.clsTask(Me.tvTache.SelectedNode.Name.Replace("T", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, MG2S_ClassLib.Objets.enExecMode.Manuel)
+          task = New B1_CrystalBox_Tools.clsTask(Me.tvTache.SelectedNode.Name.Replace("T", ""), B1_CrystalBox_Tools.B1CrystalBox_Tools.AdocnParams, IXVINOR_ClassLib.Objets.enExecMode.Manuel)
           task.Load()
           Me.tbTasksName.Text = task.Name
           Me.mtbTimeOut.Text = task.TimeOut.ToString
@@ -396,7 +396,7 @@ Partial Public Class frmPlanif
 
   Private Sub cbUnitValue1_DropDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbUnitValue1.DropDown
     Try
-      B1_CrystalBox_Tools.B1CrystalBox_Tools.cbUnitValue1_DropDown(Me.cbUnitValue1, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.ftLinked)
+      B1_CrystalBox_Tools.B1CrystalBox_Tools.cbUnitValue1_DropDown(Me.cbUnitValue1, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.Win)
     Catch ex As Exception
       MsgBox("InitUnitValue1 : " & ex.Message & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical)
     End Try
@@ -404,7 +404,7 @@ Partial Public Class frmPlanif
 
   Private Sub cbEachMode_DropDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbEachMode.DropDown
     Try
-      B1_CrystalBox_Tools.B1CrystalBox_Tools.cbEachMode_DropDown(Me.cbEachMode, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.ftLinked)
+      B1_CrystalBox_Tools.B1CrystalBox_Tools.cbEachMode_DropDown(Me.cbEachMode, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.Win)
     Catch ex As Exception
       MsgBox("InitEachMode : " & ex.Message & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical)
     End Try

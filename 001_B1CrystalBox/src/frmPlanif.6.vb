@@ -163,7 +163,7 @@ Partial Public Class frmPlanif
                 myWaiter.Show("Chargement des paramètres du RPT...", "CC")
                 Application.DoEvents()
                 Try
-                    LoadRPTParams(strCodeFichier, dgvParams, tvTache, AdocnParams, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.frmPlanif)
+                    LoadRPTParams(strCodeFichier, dgvParams, tvTache, AdocnParams, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.Win)
                     myWaiter.Close()
                 Catch ex As Exception
                     Throw New Exception("Erreur lors du chargement des paramètres RPT : " & ex.Message, ex)
@@ -241,7 +241,7 @@ suiteU:
 
                 Try
                     'emails externes
-                    LoadExternalEmail(strCodeFichier, dgvemail, AdocnParams, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.frmPlanif)
+                    LoadExternalEmail(strCodeFichier, dgvemail, AdocnParams, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.Win)
                 Catch ex As Exception
                     Throw New Exception("Erreur lors du chargement des emails externes : " & ex.Message, ex)
                 End Try
@@ -279,7 +279,7 @@ suiteU:
                         For Each rsAuto In tabAuto.Rows
 
                             Dim strAttPath As String = rsAuto.Item("FilePath").ToString
-                            AddAttachmentToListView(lvExpAttachment, strAttPath, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.frmPlanif)
+                            AddAttachmentToListView(lvExpAttachment, strAttPath, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.Win)
                         Next
                     End If
                 Catch ex As Exception
@@ -375,9 +375,9 @@ suiteU:
                     End While
                     ' The DI API recordset is a COM object and is released on both the success and
                     ' failure paths.
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
+                    If Runtime.InteropServices.Marshal.IsComObject(oRs) Then Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
                 Catch ex As Exception
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
+                    If Runtime.InteropServices.Marshal.IsComObject(oRs) Then Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
                 End Try
             Catch ex As Exception
             End Try
@@ -561,7 +561,7 @@ suiteU:
             tbParamsSQL.Text = ""
             ' -1 is passed where an export code is expected, loading the RPT parameter rows with
             ' no stored export.
-            LoadRPTParams(-1, dgvParams, tvTache, AdocnParams, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.frmPlanif)
+            LoadRPTParams(-1, dgvParams, tvTache, AdocnParams, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.Win)
             ' Runs after LoadRPTParams so the freshly loaded rows start with empty values.
             initParams()
             initUsersSAP()

@@ -185,14 +185,14 @@ Partial Public Class frmPlanif
         If OFD_Attachments.ShowDialog = System.Windows.Forms.DialogResult.OK Then
             Dim drRow As DataRow = Nothing
             For Each sAttach As String In OFD_Attachments.FileNames
-                AddAttachmentToListView(lvExpAttachment, sAttach, B1CrystalBox_Tools.enFormManager.B1C)
+                AddAttachmentToListView(lvExpAttachment, sAttach, B1CrystalBox_Tools.enFormManager.Win)
             Next
         End If
     End Sub
 
     ' Affichage d'un attachement.
     Private Sub bConsult_Click(sender As System.Object, e As System.EventArgs) Handles bAttachmentsConsult.Click
-        ConsultAttachment(lvExpAttachment, B1CrystalBox_Tools.enFormManager.B1C)
+        ConsultAttachment(lvExpAttachment, B1CrystalBox_Tools.enFormManager.Win)
     End Sub
 #End Region
 

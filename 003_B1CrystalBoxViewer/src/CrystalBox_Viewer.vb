@@ -1,6 +1,6 @@
 Imports System.Threading
 
-Public Class CrystalBox_Viewer
+Partial Public Class CrystalBox_Viewer
     Private Shared _RunMode As enRunMode
     Private Shared _Params As clsParams
     Private Shared _ExportedFile As String
@@ -15,6 +15,7 @@ Public Class CrystalBox_Viewer
         ModeApplication
         ModeAuto
         ModeDLL
+        UnknowMode
     End Enum
 
     Public Enum enExportStatut
@@ -95,7 +96,7 @@ Public Class CrystalBox_Viewer
         Dim BoolAuthWin As Boolean = False, ModeCnx As GarreVik.ICrystalDefinition.ICrystalReport.en_ModeCnx = 0
         ' An empty pCommand means the process command line is parsed.
         If pCommand = "" Then pCommand = Command()
-        pReport.ReplaceConType = GarreVik.ICrystalDefinition.ICrystalReport.en_ReplaceConType.rctAuto
+        pReport.ReplaceConType = GarreVik.ICrystalDefinition.ICrystalReport.en_ReplaceConType.en_All
         ' An option value runs from after the tag to the next slash, so "/mode:B1H /setdb:X" gives
         ' "B1H".
         If pCommand.Contains("/mode:") Then
@@ -104,14 +105,14 @@ Public Class CrystalBox_Viewer
         Else
             sMode = Params.SQL_MODE_CNX
         End If
-        ' Any other mode, including the default "MSSQL", keeps rctAuto and ModeCnx 0.
+        ' Any other mode, including the default "MSSQL", keeps en_All and ModeCnx 0.
         Select Case sMode
             Case "B1H"
-                pReport.ReplaceConType = GarreVik.ICrystalDefinition.ICrystalReport.en_ReplaceConType.rctHANA
-                ModeCnx = GarreVik.ICrystalDefinition.ICrystalReport.en_ModeCnx.ModeHana
+                pReport.ReplaceConType = GarreVik.ICrystalDefinition.ICrystalReport.en_ReplaceConType.en_ODBC_ONLY
+                ModeCnx = GarreVik.ICrystalDefinition.ICrystalReport.en_ModeCnx.B1H
             Case "B1A"
-                pReport.ReplaceConType = GarreVik.ICrystalDefinition.ICrystalReport.en_ReplaceConType.rctAccessOrOther
-                ModeCnx = GarreVik.ICrystalDefinition.ICrystalReport.en_ModeCnx.ModeAccess
+                pReport.ReplaceConType = GarreVik.ICrystalDefinition.ICrystalReport.en_ReplaceConType.en_All
+                ModeCnx = GarreVik.ICrystalDefinition.ICrystalReport.en_ModeCnx.B1A
         End Select
 
         ' The stored logon is applied first, so any /setdb, /setserver, /setlogin, /setpassword or

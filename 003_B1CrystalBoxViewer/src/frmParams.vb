@@ -1,4 +1,5 @@
-Imports MG2S_ClassLib.Objets
+Imports IXVINOR_ClassLib.Objets
+Imports B1CrystalBox_Viewer.CrystalBox_Viewer
 
 Public Class frmParams
 
@@ -97,7 +98,7 @@ Public Class frmParams
 
         Try
             ' mail du support
-            Dim sData As String = MG2S_ClassLib.Objets.InputBox("Adresse email du support : ", "Test d'envoi d'email", "", False)
+            Dim sData As String = IXVINOR_ClassLib.Objets.InputBox("Adresse email du support : ", "Test d'envoi d'email", "", False)
 
             If Not IsStrEmailValid(sData) Then
                 MsgBox("Le mail de support n'est pas une adresse email valide !", MsgBoxStyle.Exclamation)

@@ -1,9 +1,9 @@
 Imports System.Runtime.InteropServices
 Imports System.IO
 Imports System.ServiceProcess
-Imports MG2S_ClassLib.Objets
+Imports IXVINOR_ClassLib.Objets
 Imports LorriNo.SBOTools
-Imports MG2S_GeneralServiceSettings
+Imports IXVINOR_GeneralServiceSettings
 
 Partial Public Class B1CrystalBox_Tools
 
@@ -74,7 +74,7 @@ Partial Public Class B1CrystalBox_Tools
             Dim oRD As GarreVik.ICrystalDefinition = ValreRio.Tools.getCrystalTools(AppName)
             ' Silent mode is on only when running as the service, so no dialog can block an
             ' unattended export.
-            oRD.SilentMode = RunMode = B1CrystalBox_Viewer.CrystalBox_Viewer.enRunMode.Service
+            oRD.SilentMode = modMaster.RunMode = B1CrystalBox_Viewer.CrystalBox_Viewer.enRunMode.ModeService
             If oRD Is Nothing Then Throw New Exception("Aucun runtime crystal report installé. Contacter votre intégrateur SAP Business One")
             Return oRD
         End Get
@@ -103,13 +103,13 @@ Partial Public Class B1CrystalBox_Tools
                 If oRS.EoF Then
                     Throw New Exception("Impossible d'accéder à la catégorie de requêtes 'SYMETIX_B1-CrystalBox', que nous venons de créer ! (" & pComp.GetLastErrorDescription & ")")
                 End If
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oCat)
+                If Marshal.IsComObject(oCat) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oCat)
             End If
 
             Dim CatId As Integer = oRS.Fields.Item("CategoryId").Value
             ' The recordset is released once CatId is read. The rest of the method does not use
             ' it.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oRS)
+            If Marshal.IsComObject(oRS) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oRS)
 
             'Requête de visualisation des Exports où l'action a été annulée
             req = "SELECT e.""Code"", e.""Name"" FROM " & IIf(IsHanaParamsCon, """MG2S_CrystalParams"".""CRFiles""", """MG2S_CrystalParams"".dbo.""CRFiles""") & " f INNER JOIN " & IIf(IsHanaParamsCon, """MG2S_CrystalParams"".""CRExports""", """MG2S_CrystalParams"".dbo.""CRExports""") & " e ON e.""CRFileCode"" = f.""Code"" AND f.""Code"" = $[$gSeq.Fichier.0]"
@@ -401,14 +401,14 @@ Partial Public Class B1CrystalBox_Tools
                     Dim cb As ComboBox = pCb
                     cb.Items.Add("")
                     cb.Items.Clear()
-                    For Each sPrinter As String In MG2S_ClassLib.Printers.GetPrintersList()
+                    For Each sPrinter As String In IXVINOR_ClassLib.Printers.GetPrintersList()
                         cb.Items.Add(sPrinter)
                     Next
                 Case enFormManager.SAP
                     Dim cb As SAPbouiCOM.ComboBox = pCb
                     UI.ComboBox.Clear(cb)
                     cb.ValidValues.Add("", "")
-                    For Each sPrinter As String In MG2S_ClassLib.Printers.GetPrintersList()
+                    For Each sPrinter As String In IXVINOR_ClassLib.Printers.GetPrintersList()
                         cb.ValidValues.Add(sPrinter, sPrinter)
                     Next
             End Select
@@ -613,6 +613,8 @@ Partial Public Class B1CrystalBox_Tools
                 .Emailer = pExport.Emailer,
                 .MailSubject = pExport.MailSubject,
                 .MailBody = pExport.MailBody,
+                .MailBodyForceHTML = pExport.MailBodyForceHTML,
+                .MailBodyEncodingHTML = pExport.MailBodyEncodingHTML,
                 .ExportFormatType = pExport.ExportFormatType,
                 .ExportFilePath = pExport.ExportFilePath,
                 .ExportFileName = pExport.ExportFileName,
@@ -802,7 +804,7 @@ Partial Public Class B1CrystalBox_Tools
                     adocn.Properties("Password").Value = Pass
                 End If
             Else
-                adocn.ConnectionString = MG2S_ClassLib.ADOTools.GetConnectionStringFromParameters(ServerName, ServerType, login, Pass, UseTrusted, IIf(ConnectOnlyServer, Nothing, DatabaseName))
+                adocn.ConnectionString = IXVINOR_ClassLib.ADOTools.GetConnectionStringFromParameters(ServerName, ServerType, login, Pass, UseTrusted, IIf(ConnectOnlyServer, Nothing, DatabaseName))
             End If
             ' Client-side cursors are used. The timeout of 900 seconds is 15 minutes.
             adocn.CursorLocation = ADODB.CursorLocationEnum.adUseClient
@@ -844,9 +846,9 @@ Partial Public Class B1CrystalBox_Tools
                     ' a valid literal.
                     rs.Open("INSERT INTO ""ExternalEmails""(""Email"", ""NotifE_Mail"", ""NotifE_MailCC"", ""NotifE_MailCCi"") VALUES('" & Replace(sEmail, "'", "''") & "',0,0,0)", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 Catch ex As Exception
-                    ' Duplicates are recognised by the text of the SQL Server error message. Any
-                    ' other error is rethrown unchanged.
-                    If ex.Message.Contains("The duplicate key value is") Then
+                    ' Duplicates are recognised by the text of the error message, common to SQL
+                    ' Server and PostgreSQL. Any other error is rethrown unchanged.
+                    If ex.Message.Contains("duplicate key value") Then
                         Throw New Exception("L'email que vous voulez ajouter existe déjà !")
                     Else : Throw
                     End If
@@ -899,7 +901,7 @@ Partial Public Class B1CrystalBox_Tools
                         rs.Open("DELETE FROM ""ExternalEmails"" WHERE ""Email"" = '" & Replace(sEmail, "'", "''") & "'", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                         rs.Open("INSERT INTO ""ExternalEmails""(""Email"",""NotifE_Mail"",""NotifE_MailCC"",""NotifE_MailCCi"") VALUES('" & Replace(sEmail, "'", "''") & "'," & s1 & "," & s2 & "," & s3 & ")", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     Catch ex As Exception
-                        If ex.Message.Contains("The duplicate key value is") Then
+                        If ex.Message.Contains("duplicate key value") Then
                             Throw New Exception("erreur d'enregistrement des email externes")
                         Else : Throw
                         End If
@@ -1058,13 +1060,13 @@ Partial Public Class B1CrystalBox_Tools
                 rs.MoveNext()
             Loop
             rs.Close()
-            Marshal.ReleaseComObject(rs)
+            If Marshal.IsComObject(rs) Then Marshal.ReleaseComObject(rs)
             rs = Nothing
 
         Catch ex As Exception
             ' The recordset is released on failure too, so the COM object does not outlive the
             ' error.
-            Marshal.ReleaseComObject(rs)
+            If Marshal.IsComObject(rs) Then Marshal.ReleaseComObject(rs)
             rs = Nothing
             Throw New Exception("executeAll : " & ex.Message)
         End Try
@@ -1108,7 +1110,7 @@ Partial Public Class B1CrystalBox_Tools
     ''' </summary>
     Public Shared Function ConnectDBParams() As ADODB.Connection
         Dim retour As ADODB.Connection = Nothing
-        Dim sWait As New MG2S_Waiter.clsWaiter
+        Dim sWait As New IXVINOR_Waiter.clsWaiter
         sWait.Show("Connection à la base de paramétrage...", "CC")
         Try
             retour = GetAdocnParams()

@@ -404,11 +404,11 @@ Public Class clsFileRPT
                 Throw New Exception("Vous ne pouvez pas exécuter ce fichier car il n'est pas enregistré dans la base de données.")
             End If
             ' The recordset COM object is released on both the success path and the error path.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
+            If System.Runtime.InteropServices.Marshal.IsComObject(oRs) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
             oRs = Nothing
         Catch ex As Exception
             AddLog(sInfo, "Erreur lors de l'exécution du fichier n°" & Code & " : " & ex.Message & ex.StackTrace, Clg.En_LogDetail.Error)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
+            If System.Runtime.InteropServices.Marshal.IsComObject(oRs) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
             oRs = Nothing
             Throw New Exception("ExecuteFile : " & ex.Message & vbCrLf & ex.StackTrace)
         End Try

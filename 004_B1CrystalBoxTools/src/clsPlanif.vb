@@ -1,5 +1,5 @@
 Imports IXVINOR_ClassLib.Objets
-Imports IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger
+Imports En_LogDetail = IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail
 
 ''' <summary>
 ''' One schedule row of the Planifications table and its export sequence. An empty Code means the
@@ -360,7 +360,7 @@ Public Class clsPlanif
             Else
                 Throw New Exception("Vous ne pouvez pas exécuter cette planification car elle n'est pas enregistré dans la base de données.")
             End If
-            Runtime.InteropServices.Marshal.ReleaseComObject(Rs)
+            If Runtime.InteropServices.Marshal.IsComObject(Rs) Then Runtime.InteropServices.Marshal.ReleaseComObject(Rs)
             Rs = Nothing
         Catch ex As Exception
             AddLog(Methode, "Erreur de l'execution de la planificiation n°" & Me.Code & " : " & ex.Message & ex.StackTrace, En_LogDetail.Erreur)
@@ -369,7 +369,7 @@ Public Class clsPlanif
             Dim Sql As String = "UPDATE ""Planifications"" SET ""DateRunningExecution"" = NULL WHERE ""Code"" = " & SqlNumber(Me.Code)
             AddLogForQuery(Methode, Sql, "IXVINOR_CrystalParams")
             Rs.Open(Sql, Me.cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
-            Runtime.InteropServices.Marshal.ReleaseComObject(Rs)
+            If Runtime.InteropServices.Marshal.IsComObject(Rs) Then Runtime.InteropServices.Marshal.ReleaseComObject(Rs)
             Rs = Nothing
             Throw New Exception("ExecutePlanification : " & ex.Message)
         End Try

@@ -48,7 +48,7 @@ Public Class frmPlanifCnxSQL
                 GlobalSaveSetting("B1-CrystalBox", "Planification", "SQLLogin", tbLog.Text, Nothing)
                 ' Must use the same key as the StrDecrypt call in Load, or the password cannot be
                 ' read back.
-                GlobalSaveSetting("B1-CrystalBox", "Planification", "SQLPass", StrCrypt(tbPass.Text, "YOUR_CRYPT_KEY"), Nothing)
+                GlobalSaveSetting("B1-CrystalBox", "Planification", "SQLPass", StrCrypt(tbPass.Text, B1CrystalBox_Tools.K), Nothing)
             End If
         Catch ex As Exception
             Dim Msg As String = "ClosedFormCnx : " & ex.Message & vbCrLf & ex.StackTrace
@@ -70,7 +70,7 @@ Public Class frmPlanifCnxSQL
             cbCnxSec.Checked = GlobalGetSetting("B1-CrystalBox", "Planification", "SQLShared", True, Nothing)
             If Not cbCnxSec.Checked Then
                 tbLog.Text = GlobalGetSetting("B1-CrystalBox", "Planification", "SQLLogin", "sa", Nothing)
-                tbPass.Text = StrDecrypt(GlobalGetSetting("B1-CrystalBox", "Planification", "SQLPass", "PassSQLsa", Nothing), "YOUR_CRYPT_KEY", False)
+                tbPass.Text = StrDecrypt(GlobalGetSetting("B1-CrystalBox", "Planification", "SQLPass", "PassSQLsa", Nothing), B1CrystalBox_Tools.K, False)
             End If
         Catch ex As Exception
             Dim Msg As String = "LoadFormCnx : " & ex.Message & vbCrLf & ex.StackTrace

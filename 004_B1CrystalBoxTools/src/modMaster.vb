@@ -32,13 +32,13 @@ Public Class modMaster
     Public Shared Function main(Optional pCommand As String = "", Optional pRunMode As CrystalBox_Viewer.enRunMode = CrystalBox_Viewer.enRunMode.UnknowMode) As enRetourMain
         Initialized = True
         ' An empty pCommand is replaced by the process command line. When both are empty, RunMode
-        ' becomes Shell.
+        ' becomes ModeAuto.
         If pCommand = "" Then pCommand = Microsoft.VisualBasic.Command()
         If pRunMode = CrystalBox_Viewer.enRunMode.UnknowMode Then
             If pCommand = Microsoft.VisualBasic.Command() Then
-                RunMode = CrystalBox_Viewer.enRunMode.Shell
+                RunMode = CrystalBox_Viewer.enRunMode.ModeAuto
             Else
-                RunMode = CrystalBox_Viewer.enRunMode.Interactive
+                RunMode = CrystalBox_Viewer.enRunMode.ModeDLL
             End If
         Else
             RunMode = pRunMode
@@ -48,7 +48,7 @@ Public Class modMaster
         If pCommand.Trim = "" Then
             Return enRetourMain.NeedFrmMaster
         Else
-            Dim ErrorExport As CrystalBox_Viewer.enExportStatut = CrystalBox_Viewer.enExportStatut.ErrorInExportOrMailing
+            Dim ErrorExport As CrystalBox_Viewer.enExportStatut = CrystalBox_Viewer.enExportStatut.FAILED
             Dim NeedStopApp As Boolean = False
             ' The export switches are checked before /printto:, so a command holding both is
             ' exported. Contains is case-sensitive. A command without any of these switches is
@@ -65,10 +65,10 @@ Public Class modMaster
                 DoPreview("", pCommand)
                 ' A preview always counts as OK. Its errors are logged by DoPreview rather than
                 ' shown.
-                ErrorExport = CrystalBox_Viewer.enExportStatut.ExportOK
+                ErrorExport = CrystalBox_Viewer.enExportStatut.OK
             End If
-            ' On failure the message box appears even in Shell mode.
-            If ErrorExport = CrystalBox_Viewer.enExportStatut.ErrorInExportOrMailing Then
+            ' On failure the message box appears even in ModeAuto.
+            If ErrorExport = CrystalBox_Viewer.enExportStatut.FAILED Then
                 MsgBox(CrystalBox_Viewer.LastErrorString)
                 Return enRetourMain.NeedFrmMaster
             Else
@@ -87,7 +87,7 @@ Public Class modMaster
         ' Uses RunMode as set by main. Called without main first, it holds whatever was last
         ' assigned.
         CrystalBox_Viewer.Init(RunMode, False)
-        If CrystalBox_Viewer.DoPreview(pFileName, pCommand) = CrystalBox_Viewer.enExportStatut.ErrorInExportOrMailing Then
+        If CrystalBox_Viewer.DoPreview(pFileName, pCommand) = CrystalBox_Viewer.enExportStatut.FAILED Then
             AddLog(CrystalBox_Viewer.LastErrorString)
         End If
     End Sub
@@ -105,7 +105,7 @@ Public Class modMaster
             ' without trying the export.
             Rs.Open("SELECT * FROM ""ParamsSMTP"" WHERE ""Code"" = 1", B1CrystalBox_Tools.AdocnParams, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If Rs.EOF Then
-                Return CrystalBox_Viewer.enExportStatut.ErrorInExportOrMailing
+                Return CrystalBox_Viewer.enExportStatut.FAILED
             Else
                 CrystalBox_Viewer.Params.Mail_Expediteur = Rs.Fields("Sender").Value.ToString
                 CrystalBox_Viewer.Params.Mail_UseSSL = CType(Rs.Fields("UseSSL").Value, Boolean)
@@ -113,11 +113,11 @@ Public Class modMaster
                 CrystalBox_Viewer.Params.Mail_AuthSMTP = CType(Rs.Fields("Auth").Value, Boolean)
                 CrystalBox_Viewer.Params.Mail_LoginSMTP = Rs.Fields("Login").Value.ToString
                 ' The password is stored encrypted and decrypted here before the viewer gets it.
-                CrystalBox_Viewer.Params.Mail_PasswordSMTP("YOUR_CRYPT_KEY") = StrDecrypt(Rs.Fields("Password").Value.ToString, "YOUR_CRYPT_KEY", False)
+                CrystalBox_Viewer.Params.Mail_PasswordSMTP(B1CrystalBox_Tools.K) = StrDecrypt(Rs.Fields("Password").Value.ToString, B1CrystalBox_Tools.K, False)
                 Rs.Close()
             End If
         Catch ex As Exception
-            Return CrystalBox_Viewer.enExportStatut.ErrorInExportOrMailing
+            Return CrystalBox_Viewer.enExportStatut.FAILED
         End Try
         Return CrystalBox_Viewer.DoExport(pCommand, pCloseAppOnEnd, pReport)
     End Function

@@ -126,8 +126,13 @@ Namespace IXVINOR_CrystalLib
             _Schema = Db
         End Sub
 
+        ' The ODBC driver writes numbers with the C library's decimal mark: keep it a point, as the server does.
+        <Runtime.InteropServices.DllImport("libc")> Private Shared Function setlocale(ByVal pCategory As Integer, ByVal pLocale As String) As IntPtr
+        End Function
+
         Private Function GetRows() As DataTable
             If _CnxString = "" Then Throw New Exception("Aucune connexion définie pour le rapport")
+            If Environment.OSVersion.Platform = PlatformID.Unix Then setlocale(1, "C") ' 1 = LC_NUMERIC
             Using cn As New OdbcConnection(_CnxString)
                 cn.Open()
                 If Not String.IsNullOrEmpty(_Schema) Then
