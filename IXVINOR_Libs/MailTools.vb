@@ -4,8 +4,8 @@ Imports System.Net.Mail
 Namespace MG2S_Mail
 
     ''' <summary>
-    ''' One e-mail sent through an SMTP server (System.Net.Mail). pTo may hold several addresses
-    ''' separated by ";" or ","; pServer is "host" (port 25) or "host:port"; the login is given to the
+    ''' One e-mail sent through an SMTP server (System.Net.Mail). pTo (and pCC, pBCC) may hold several
+    ''' addresses separated by ";" or ","; pServer is "host" (port 25) or "host:port"; the login is given to the
     ''' server only when not empty; pIsHtml marks the body as HTML; pAttachments are file paths.
     ''' </summary>
     Public Class MailTools
@@ -16,12 +16,18 @@ Namespace MG2S_Mail
         Public Sub New(ByVal pFrom As String, ByVal pTo As String, ByVal pSubject As String, ByVal pBody As String,
                        ByVal pServer As String, ByVal pLogin As String, ByVal pPassword As String,
                        Optional ByVal pIsHtml As Boolean = False, Optional ByVal pAttachments As IEnumerable(Of String) = Nothing,
-                       Optional ByVal pSSL As Boolean = False)
+                       Optional ByVal pSSL As Boolean = False, Optional ByVal pCC As String = "", Optional ByVal pBCC As String = "")
             Try
                 _Message = New MailMessage
                 _Message.From = New MailAddress(pFrom)
                 For Each sTo As String In pTo.Split(New Char() {";"c, ","c}, StringSplitOptions.RemoveEmptyEntries)
                     If sTo.Trim <> "" Then _Message.To.Add(sTo.Trim)
+                Next
+                For Each sCC As String In pCC.Split(New Char() {";"c, ","c}, StringSplitOptions.RemoveEmptyEntries)
+                    If sCC.Trim <> "" Then _Message.CC.Add(sCC.Trim)
+                Next
+                For Each sBCC As String In pBCC.Split(New Char() {";"c, ","c}, StringSplitOptions.RemoveEmptyEntries)
+                    If sBCC.Trim <> "" Then _Message.Bcc.Add(sBCC.Trim)
                 Next
                 _Message.Subject = pSubject
                 _Message.Body = pBody

@@ -58,6 +58,16 @@ Namespace IXVINOR_ClassLib
         End Function
 
         ''' <summary>
+        ''' XML text without its declaration (&lt;?xml …?&gt;) and the characters that XML can't hold
+        ''' (as FixUnicodeString). pTrim also removes the spaces around it.
+        ''' </summary>
+        Public Shared Function StrCleanInnerXML(ByVal pXML As String, Optional ByVal pTrim As Boolean = False) As String
+            Dim s As String = FixUnicodeString(pXML)
+            If s.TrimStart.StartsWith("<?xml") Then s = s.Substring(s.IndexOf("?>") + 2)
+            Return If(pTrim, s.Trim, s)
+        End Function
+
+        ''' <summary>
         ''' Date as SQL text 'yyyy-MM-dd HH:mm:ss' (accepted by SQL Server, HANA and PostgreSQL).
         ''' pWithQuotes adds the quotes; without pWithTime only the date is given.
         ''' </summary>
@@ -79,6 +89,10 @@ Namespace IXVINOR_ClassLib
             If pValue Is Nothing OrElse IsDBNull(pValue) Then Return 0
             If IsNumeric(pValue) AndAlso Not TypeOf pValue Is String Then Return CDbl(pValue)
             Return Val(pValue.ToString.Trim.Replace(",", "."))
+        End Function
+
+        Public Shared Function Min(ByVal pValue1 As Integer, ByVal pValue2 As Integer) As Integer
+            Return Math.Min(pValue1, pValue2)
         End Function
 #End Region
 

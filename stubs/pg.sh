@@ -1,7 +1,8 @@
 #!/usr/bin/env bash
 # Stand-in for the SAP HANA database server: a throwaway PostgreSQL cluster on 127.0.0.1.
 # Usage: stubs/pg.sh start | stop | company SCHEMA.  Port from B1_PGPORT (default 54329), data in B1_PGDATA.
-# "company SCHEMA" (re)creates that SAP company schema in the database B1_PGDATABASE (default b1) from stubs/company.sql.
+# "company SCHEMA" (re)creates that SAP company schema in the database B1_PGDATABASE (default b1) from stubs/company.sql
+# (and the HANA catalog views of stubs/hana_sys.sql).
 # The role and database "b1" (password "b1") hold the parameter schema and the company schemas.
 set -e
 PORT=${B1_PGPORT:-54329}
@@ -28,6 +29,6 @@ case "$1" in
     S=${2//\"/\"\"}
     PGPASSWORD=b1 psql -h 127.0.0.1 -p "$PORT" -U b1 -q -v ON_ERROR_STOP=1 "${B1_PGDATABASE:-b1}" \
       -c "SET client_min_messages TO warning" -c "DROP SCHEMA IF EXISTS \"$S\" CASCADE" -c "CREATE SCHEMA \"$S\"" -c "SET search_path TO \"$S\"" \
-      -f "$(dirname "$0")/company.sql" ;;
+      -f "$(dirname "$0")/company.sql" -f "$(dirname "$0")/hana_sys.sql" ;;
   *) echo "usage: $0 start|stop|company SCHEMA"; exit 2 ;;
 esac

@@ -15,7 +15,7 @@ Public Module TestHelpers
         Dim t As New System.Windows.Forms.Timer With {.Interval = 300}
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
-                                   If f.IsDisposed OrElse Not seen.Add(f) Then Continue For
+                                   If f.IsDisposed OrElse Not f.Visible OrElse Not seen.Add(f) Then Continue For
                                    If f.GetType.Name = "MessageBoxForm" Then
                                        said.Add(f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
                                        If pReply = DialogResult.None Then f.Close() Else f.DialogResult = pReply
@@ -33,7 +33,7 @@ Public Module TestHelpers
         Return said
     End Function
 
-    ''' <summary>A tiny local SMTP receiver (stands in for the mail server): keeps each message as text.</summary>
+    ''' <summary>A tiny local SMTP receiver (stands in for the mail server): keeps each message as text, after its RCPT lines.</summary>
     Public Class SmtpReceiver
         Implements IDisposable
         Public ReadOnly Messages As New List(Of String)
@@ -50,7 +50,7 @@ Public Module TestHelpers
             Try
                 Do
                     Using c As TcpClient = _Listener.AcceptTcpClient(), r As New StreamReader(c.GetStream), w As New StreamWriter(c.GetStream) With {.AutoFlush = True, .NewLine = vbCrLf}
-                        Dim data As Text.StringBuilder = Nothing
+                        Dim data As Text.StringBuilder = Nothing, rcpt As New Text.StringBuilder
                         w.WriteLine("220 test")
                         Do
                             Dim l As String = r.ReadLine()
@@ -61,7 +61,9 @@ Public Module TestHelpers
                                 data = Nothing
                                 w.WriteLine("250 OK")
                             ElseIf l.ToUpper.StartsWith("DATA") Then
-                                data = New Text.StringBuilder : w.WriteLine("354 OK")
+                                data = New Text.StringBuilder(rcpt.ToString) : rcpt.Clear() : w.WriteLine("354 OK")
+                            ElseIf l.ToUpper.StartsWith("RCPT") Then
+                                rcpt.AppendLine(l) : w.WriteLine("250 OK")
                             ElseIf l.ToUpper.StartsWith("QUIT") Then
                                 w.WriteLine("221 OK") : Exit Do
                             Else

@@ -6,6 +6,11 @@ Public Class frmMenuPrincipal
     ''' This instance is held WithEvents only so that Preview_Ended can be handled here.
     ''' </summary>
     Private WithEvents modmasterForEvent As New CrystalBox_Viewer
+    ''' <summary>
+    ''' Under Mono each change of ShowInTaskbar recreates the window and raises Load again; the start
+    ''' below runs once, so the menu keeps the taskbar state the init gave it.
+    ''' </summary>
+    Private bLoaded As Boolean = False
 
     Private Sub bPlanifier_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bPlanifier.Click
         Dim frmplanif As New frmPlanif
@@ -106,6 +111,8 @@ Public Class frmMenuPrincipal
 
     Private Sub frmMenuPrincipal_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim adocnB1CBParams As ADODB.Connection
+        If bLoaded Then Exit Sub
+        bLoaded = True
 
         'Paramétre la classe de licence :
         LorriNo.LicenseLib.AppName = "B1-CrystalBox"

@@ -74,7 +74,7 @@ Public Class XMLHelper
         ''' </summary>
         Public Sub Dispose() Implements IDisposable.Dispose
             If oDoc IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oDoc)
+                If System.Runtime.InteropServices.Marshal.IsComObject(oDoc) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oDoc)
                 oDoc = Nothing
             End If
         End Sub
@@ -267,7 +267,7 @@ Public Class XMLHelper
                                         "Détail=" & SBOcomp.GetLastErrorDescription)
                 End If
             End If
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Doc)
+            If System.Runtime.InteropServices.Marshal.IsComObject(Doc) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(Doc)
         End Sub
 
 

@@ -109,7 +109,7 @@ Public Class clsEcotaxe
                         ' remain.
                         If lOITM_Ecotaxe.Add <> 0 Then Throw New Exception("Impossible de créer le champ '" & clsEcotaxe.CategoryFMS & lNum.ToString & "' pour la table 'OITM' : " & SBOTools.SBOcomp.GetLastErrorDescription)
 
-                        Call Runtime.InteropServices.Marshal.ReleaseComObject(lOITM_Ecotaxe)
+                        If Marshal.IsComObject(lOITM_Ecotaxe) Then Call Runtime.InteropServices.Marshal.ReleaseComObject(lOITM_Ecotaxe)
 
                         lResult = True
                     End If
@@ -161,7 +161,7 @@ Public Class clsEcotaxe
 
                 lResult = True
             End If
-            Call Runtime.InteropServices.Marshal.ReleaseComObject(lOPT1_EcotaxeUDO)
+            If Marshal.IsComObject(lOPT1_EcotaxeUDO) Then Call Runtime.InteropServices.Marshal.ReleaseComObject(lOPT1_EcotaxeUDO)
 
             lOPT1_EcotaxeUDO = Nothing
 
@@ -318,7 +318,7 @@ Public Class clsEcotaxe
                     End Try
                 End If
 
-                Runtime.InteropServices.Marshal.ReleaseComObject(lGS)
+                If Marshal.IsComObject(lGS) Then Runtime.InteropServices.Marshal.ReleaseComObject(lGS)
             Catch ex As Exception
                 Throw New Exception("Erreur lors de la récupération des règles d'ecotaxe (ancien système vers le nouveau) : " & ex.Message, ex)
             End Try
@@ -661,9 +661,9 @@ Public Class clsEcotaxe
 
                     lDatas = lLineData.Split(vbTab)
 
-                    Call System.Runtime.InteropServices.Marshal.ReleaseComObject(lGD_Linked)
-                    Call System.Runtime.InteropServices.Marshal.ReleaseComObject(lGDC_Linked)
-                    Call System.Runtime.InteropServices.Marshal.ReleaseComObject(lGD)
+                    If Marshal.IsComObject(lGD_Linked) Then Call System.Runtime.InteropServices.Marshal.ReleaseComObject(lGD_Linked)
+                    If Marshal.IsComObject(lGDC_Linked) Then Call System.Runtime.InteropServices.Marshal.ReleaseComObject(lGDC_Linked)
+                    If Marshal.IsComObject(lGD) Then Call System.Runtime.InteropServices.Marshal.ReleaseComObject(lGD)
                 Loop
             End If
         Catch ex As Exception
@@ -731,9 +731,9 @@ Public Class clsEcotaxe
 
                     lDatas = lLineData.Split(vbTab)
 
-                    Call System.Runtime.InteropServices.Marshal.ReleaseComObject(lGD_Linked)
-                    Call System.Runtime.InteropServices.Marshal.ReleaseComObject(lGDC_Linked)
-                    Call System.Runtime.InteropServices.Marshal.ReleaseComObject(lGD)
+                    If Marshal.IsComObject(lGD_Linked) Then Call System.Runtime.InteropServices.Marshal.ReleaseComObject(lGD_Linked)
+                    If Marshal.IsComObject(lGDC_Linked) Then Call System.Runtime.InteropServices.Marshal.ReleaseComObject(lGDC_Linked)
+                    If Marshal.IsComObject(lGD) Then Call System.Runtime.InteropServices.Marshal.ReleaseComObject(lGD)
                 Loop
             End If
         Catch ex As Exception
@@ -888,7 +888,7 @@ Public Class clsEcotaxe
         If Not lComp_UdoOPT1_ECOTAXE.GetByKey("OPT1_ECOTAXE") Then
             Call SBOTools.AddLog("L'UDO ""OPT1_ECOTAXE"" n'existe pas => vérification par présence de l'UDT ""OPT1_DEEE""", 6)
 
-            Call Runtime.InteropServices.Marshal.ReleaseComObject(lComp_UdoOPT1_ECOTAXE)
+            If Marshal.IsComObject(lComp_UdoOPT1_ECOTAXE) Then Call Runtime.InteropServices.Marshal.ReleaseComObject(lComp_UdoOPT1_ECOTAXE)
             If SBOTools.UDTExists("OPT1_DEEE") Then
                 ' Si l'UDT OPT1_DEEE existe => Passage en gestion via DEEE/SORECOP
                 Call SBOTools.AddLog("L'UDT ""OPT1_DEEE"" existe => mode de gestion = " & clsEcotaxe.en_EcotaxeManagement.DEEE_SORECOP_UDT.ToString, 6)
@@ -900,7 +900,7 @@ Public Class clsEcotaxe
         Else
             Call SBOTools.AddLog("L'UDO ""OPT1_ECOTAXE"" existe => mode de gestion = " & clsEcotaxe.en_EcotaxeManagement.Ecotaxe_UDO.ToString, 6)
 
-            Call Runtime.InteropServices.Marshal.ReleaseComObject(lComp_UdoOPT1_ECOTAXE)
+            If Marshal.IsComObject(lComp_UdoOPT1_ECOTAXE) Then Call Runtime.InteropServices.Marshal.ReleaseComObject(lComp_UdoOPT1_ECOTAXE)
             Return clsEcotaxe.en_EcotaxeManagement.Ecotaxe_UDO
         End If
     End Function

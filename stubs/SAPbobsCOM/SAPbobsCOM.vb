@@ -5,17 +5,24 @@
 ' (Debian's "PostgreSQL Unicode" driver). The B1 user sign-in (UserName / Password) is not rebuilt.
 ' Business objects keep their data in the company schema's tables, under SAP's names (stubs/company.sql):
 ' OQCN (query categories), OUQR (user queries), CSHS (formatted searches), OALR / OAIB (internal messages),
-' OUSR (users). Enum values keep SAP's numbers.
+' OUSR (users); marketing documents (Documents.vb) as XML in DI_DOCS; user tables, fields and objects and
+' the company service (UserObjects.vb) in OUTB, CUFD, OUDO / UDO1 and the user tables. Enum values keep SAP's numbers.
 Imports System.Data.Odbc
 Imports System.Runtime.InteropServices
 
 Namespace SAPbobsCOM
 
     Public Enum BoObjectTypes
+        oOrders = 17
+        oQuotations = 23
         oMessages = 81
         oQueryCategories = 134
+        oUserFields = 152
+        oUserTables = 153
         oUserQueries = 160
+        oUserObjectsMD = 206
         oFormattedSearches = 219
+        BoBridge = 279
         BoRecordset = 300
     End Enum
 
@@ -69,10 +76,14 @@ Namespace SAPbobsCOM
         Public Property Password As String = ""
         Public Property UseTrusted As Boolean
         Public Property LicenseServer As String = ""
+        ' XML of business objects: as text (True) or in files named by the callers (False).
+        Public Property XMLAsString As Boolean
+        Public Property XmlExportType As BoXmlExportTypes = BoXmlExportTypes.xet_AllNodes
 
         Private _Odbc As OdbcConnection
         Private _LastErrorCode As Integer
         Private _LastErrorDescription As String = ""
+        Friend _NewObjectKey As String = ""
 
         ' 10.0 (a number, as the DI API gives it).
         Public ReadOnly Property Version As Integer
@@ -154,8 +165,35 @@ Namespace SAPbobsCOM
                 Case BoObjectTypes.oUserQueries : Return New UserQueries With {._Comp = Me}
                 Case BoObjectTypes.oFormattedSearches : Return New FormattedSearches With {._Comp = Me}
                 Case BoObjectTypes.oMessages : Return New Messages With {._Comp = Me}
+                Case BoObjectTypes.oOrders, BoObjectTypes.oQuotations : Return New Documents(Me, Object1)
+                Case BoObjectTypes.BoBridge : Return New SBObob
+                Case BoObjectTypes.oUserTables : Return New UserTablesMD With {._Comp = Me}
+                Case BoObjectTypes.oUserFields : Return New UserFieldsMD With {._Comp = Me}
+                Case BoObjectTypes.oUserObjectsMD : Return New UserObjectsMD With {._Comp = Me}
                 Case Else : Throw New Exception("Objet métier non pris en charge : " & Object1.ToString)
             End Select
+        End Function
+
+        ' A document, or a user-defined object (AdmInfo Object 206), read from its XML (text or file, as XMLAsString says).
+        Public Function GetBusinessObjectFromXML(ByVal FileName As String, ByVal Index As Integer) As Object
+            Dim sXml As String = If(XMLAsString, FileName, IO.File.ReadAllText(FileName))
+            If sXml.Contains("<Object>206</Object>") Then
+                Dim oUDO As New UserObjectsMD With {._Comp = Me}
+                oUDO.LoadXml(sXml)
+                Return oUDO
+            End If
+            Dim oDoc As New Documents(Me, BoObjectTypes.oOrders)
+            oDoc.Load(FileName)
+            Return oDoc
+        End Function
+
+        Public Function GetCompanyService() As CompanyService
+            Return New CompanyService With {._Comp = Me}
+        End Function
+
+        ' Key of the last object added.
+        Public Function GetNewObjectKey() As String
+            Return _NewObjectKey
         End Function
 
         ' Runs one statement with ? markers; its rows (an empty table when it returns none) and, in each
