@@ -41,28 +41,27 @@ Namespace IXVINOR_ClassLib
             Return pColumn & " = ?"
         End Function
 
+        ' Does the routine pName of kind pKind ("Function" or "Procedure") exist in the database (HANA: schema) pDatabase.
+        Private Shared Function RoutineExists(ByVal pCn As ADODB.Connection, ByVal pDatabase As String, ByVal pName As String, ByVal pServerType As SAPbobsCOM.BoDataServerTypes, ByVal pKind As String) As Boolean
+            Try
+                Dim sKind As String = pKind.ToUpper
+                If pServerType = SAPbobsCOM.BoDataServerTypes.dst_HANADB Then
+                    Return CInt(QueryColumn(pCn, "SELECT COUNT(*) FROM ""SYS"".""" & sKind & "S"" WHERE ""SCHEMA_NAME"" = ? AND """ & sKind & "_NAME"" = ?", pDatabase, pName)(0)) > 0
+                End If
+                Return CInt(QueryColumn(pCn, "SELECT COUNT(*) FROM INFORMATION_SCHEMA.ROUTINES WHERE ROUTINE_CATALOG = ? AND ROUTINE_NAME = ? AND ROUTINE_TYPE = '" & sKind & "'", pDatabase, pName)(0)) > 0
+            Catch ex As Exception
+                Throw New Exception(pKind & "Exists : " & ex.Message)
+            End Try
+        End Function
+
         ''' <summary>Does the SQL function pName exist in the database (HANA: schema) pDatabase.</summary>
         Public Shared Function FunctionExists(ByVal pCn As ADODB.Connection, ByVal pDatabase As String, ByVal pName As String, ByVal pServerType As SAPbobsCOM.BoDataServerTypes) As Boolean
-            Try
-                If pServerType = SAPbobsCOM.BoDataServerTypes.dst_HANADB Then
-                    Return CInt(QueryColumn(pCn, "SELECT COUNT(*) FROM ""SYS"".""FUNCTIONS"" WHERE ""SCHEMA_NAME"" = ? AND ""FUNCTION_NAME"" = ?", pDatabase, pName)(0)) > 0
-                End If
-                Return CInt(QueryColumn(pCn, "SELECT COUNT(*) FROM INFORMATION_SCHEMA.ROUTINES WHERE ROUTINE_CATALOG = ? AND ROUTINE_NAME = ? AND ROUTINE_TYPE = 'FUNCTION'", pDatabase, pName)(0)) > 0
-            Catch ex As Exception
-                Throw New Exception("FunctionExists : " & ex.Message)
-            End Try
+            Return RoutineExists(pCn, pDatabase, pName, pServerType, "Function")
         End Function
 
         ''' <summary>Does the stored procedure pName exist in the database (HANA: schema) pDatabase.</summary>
         Public Shared Function ProcedureExists(ByVal pCn As ADODB.Connection, ByVal pDatabase As String, ByVal pName As String, ByVal pServerType As SAPbobsCOM.BoDataServerTypes) As Boolean
-            Try
-                If pServerType = SAPbobsCOM.BoDataServerTypes.dst_HANADB Then
-                    Return CInt(QueryColumn(pCn, "SELECT COUNT(*) FROM ""SYS"".""PROCEDURES"" WHERE ""SCHEMA_NAME"" = ? AND ""PROCEDURE_NAME"" = ?", pDatabase, pName)(0)) > 0
-                End If
-                Return CInt(QueryColumn(pCn, "SELECT COUNT(*) FROM INFORMATION_SCHEMA.ROUTINES WHERE ROUTINE_CATALOG = ? AND ROUTINE_NAME = ? AND ROUTINE_TYPE = 'PROCEDURE'", pDatabase, pName)(0)) > 0
-            Catch ex As Exception
-                Throw New Exception("ProcedureExists : " & ex.Message)
-            End Try
+            Return RoutineExists(pCn, pDatabase, pName, pServerType, "Procedure")
         End Function
 
         ''' <summary>

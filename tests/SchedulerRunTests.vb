@@ -240,12 +240,7 @@ Public Class SchedulerRunTests
         Assert.Equal(modMaster.enRetourMain.DontNeedFrmMaster, Main(sCmd))
         Assert.Empty(said)
         Dim f As Form = Nothing
-        For i As Integer = 1 To 100
-            f = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Text = "Aperçu")
-            If f IsNot Nothing Then Exit For
-            Threading.Thread.Sleep(100)
-        Next
-        Assert.Equal(2, CInt(f.Invoke(Function() CType(f.Controls(0), DataGridView).Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))))
+        Assert.Equal(2, PreviewRows(f))
         f.Invoke(Sub() f.Close())
     End Sub
 

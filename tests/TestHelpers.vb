@@ -33,6 +33,17 @@ Public Module TestHelpers
         Return said
     End Function
 
+    ''' <summary>Waits up to 10 s for the preview window ("Aperçu"), given back in pForm, and counts the rows of its grid.</summary>
+    Public Function PreviewRows(ByRef pForm As Form) As Integer
+        For i As Integer = 1 To 100
+            pForm = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Text = "Aperçu")
+            If pForm IsNot Nothing Then Exit For
+            Thread.Sleep(100)
+        Next
+        Dim f As Form = pForm
+        Return CInt(f.Invoke(Function() CType(f.Controls(0), DataGridView).Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow)))
+    End Function
+
     ''' <summary>A tiny local SMTP receiver (stands in for the mail server): keeps each message as text, after its RCPT lines.</summary>
     Public Class SmtpReceiver
         Implements IDisposable

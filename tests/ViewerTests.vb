@@ -133,12 +133,7 @@ Public Class ViewerTests
         Try
             Assert.Equal(CrystalBox_Viewer.enExportStatut.OK, CrystalBox_Viewer.DoPreview("", Rpt & Logon & " /setparm:Client=C1"))
             Dim f As Form = Nothing
-            For i As Integer = 1 To 100
-                f = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Text = "Aperçu")
-                If f IsNot Nothing Then Exit For
-                Threading.Thread.Sleep(100)
-            Next
-            Assert.Equal(2, CInt(f.Invoke(Function() CType(f.Controls(0), DataGridView).Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))))
+            Assert.Equal(2, PreviewRows(f))
             Assert.False(ended.WaitOne(0))
             f.Invoke(Sub() f.Close())
             Assert.True(ended.WaitOne(10000))

@@ -83,7 +83,7 @@ Partial Public Class B1CrystalBox_Tools
 #End Region
 
 #Region "Lecture de la base de paramétrage"
-    Private Shared Function NewCommand(ByRef cnADO As ADODB.Connection, ByVal sSQL As String, ByVal ParamArray pValues() As String) As ADODB.Command
+    Friend Shared Function NewCommand(ByRef cnADO As ADODB.Connection, ByVal sSQL As String, ByVal ParamArray pValues() As String) As ADODB.Command
         Dim oCmd As New ADODB.Command
         oCmd.ActiveConnection = cnADO
         oCmd.CommandText = sSQL
@@ -110,16 +110,21 @@ Partial Public Class B1CrystalBox_Tools
         End Try
     End Function
 
+    ' Column pColumn of "Config" row 1; DBNull when unset.
+    Private Shared Function GetConfig(ByVal pColumn As String) As Object
+        Dim rs As New ADODB.Recordset
+        rs.Open("SELECT """ & pColumn & """ FROM ""Config"" WHERE ""Code"" = 1", AdocnParams, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        GetConfig = If(rs.EOF, DBNull.Value, rs.Fields(pColumn).Value)
+        rs.Close()
+    End Function
+
     ''' <summary>
     ''' "Config"."ExeInThread" of row 1; False when unset.
     ''' </summary>
     Public Shared Function IsExeInThread() As Boolean
-        Dim rs As New ADODB.Recordset
         Try
-            IsExeInThread = False
-            rs.Open("SELECT ""ExeInThread"" FROM ""Config"" WHERE ""Code"" = 1", AdocnParams, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
-            If Not rs.EOF AndAlso Not IsDBNull(rs.Fields("ExeInThread").Value) Then IsExeInThread = CBool(rs.Fields("ExeInThread").Value)
-            rs.Close()
+            Dim v As Object = GetConfig("ExeInThread")
+            Return Not IsDBNull(v) AndAlso CBool(v)
         Catch ex As Exception
             Throw New Exception("IsExeInThread : " & ex.Message)
         End Try
@@ -129,12 +134,8 @@ Partial Public Class B1CrystalBox_Tools
     ''' "Config"."EmailSupport" of row 1; "" when unset.
     ''' </summary>
     Public Shared Function GetEmailSupport() As String
-        Dim rs As New ADODB.Recordset
         Try
-            GetEmailSupport = ""
-            rs.Open("SELECT ""EmailSupport"" FROM ""Config"" WHERE ""Code"" = 1", AdocnParams, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
-            If Not rs.EOF Then GetEmailSupport = rs.Fields("EmailSupport").Value.ToString
-            rs.Close()
+            Return GetConfig("EmailSupport").ToString
         Catch ex As Exception
             Throw New Exception("GetEmailSupport : " & ex.Message)
         End Try

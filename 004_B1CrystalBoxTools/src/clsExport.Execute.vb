@@ -140,20 +140,14 @@ Partial Public Class clsExport
             If Receivers.GetNotifEmailCC(sKey) = "1" Then lCC.Add(sMail)
             If Receivers.GetNotifEmailCCi(sKey) = "1" Then lBCC.Add(sMail)
         Next
-        If EmailSQL <> "" Then
-            oRS.DoQuery(WithAlias(EmailSQL, pRS, pHT, True))
+        For Each t In {Tuple.Create(EmailSQL, lTo), Tuple.Create(AttachmentsSQL, lFiles)}
+            If t.Item1 = "" Then Continue For
+            oRS.DoQuery(WithAlias(t.Item1, pRS, pHT, True))
             While Not oRS.EoF
-                lTo.Add(oRS.Fields.Item(0).Value.ToString)
+                t.Item2.Add(oRS.Fields.Item(0).Value.ToString)
                 oRS.MoveNext()
             End While
-        End If
-        If AttachmentsSQL <> "" Then
-            oRS.DoQuery(WithAlias(AttachmentsSQL, pRS, pHT, True))
-            While Not oRS.EoF
-                lFiles.Add(oRS.Fields.Item(0).Value.ToString)
-                oRS.MoveNext()
-            End While
-        End If
+        Next
 
         Dim strSubject As String = WithAlias(getStrWithAlias(MailSubject, True), pRS, pHT, False)
         Dim strBody As String = WithAlias(getStrWithAlias(MailBody, True), pRS, pHT, False)

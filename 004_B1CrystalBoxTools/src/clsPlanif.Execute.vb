@@ -11,7 +11,7 @@ Partial Public Class clsPlanif
         Dim Rs As New ADODB.Recordset
         Try
             ExecuteFiles = False
-            Rs.Open(NewCommand("SELECT ""Code"" FROM ""CRFiles"" WHERE ""TaskCode"" = ? ORDER BY ""Code""", Me.TaskCode), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+            Rs.Open(B1CrystalBox_Tools.NewCommand(cnADO, "SELECT ""Code"" FROM ""CRFiles"" WHERE ""TaskCode"" = ? ORDER BY ""Code""", Me.TaskCode), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             While Not Rs.EOF
                 AddLog(Methode, "Exécution du fichier n°" & Rs.Fields("Code").Value.ToString, En_LogDetail.Detail)
                 Dim oFile As New clsFileRPT(Rs.Fields("Code").Value.ToString, Me.cnADO, Me.ExecutionMode)

@@ -3,16 +3,6 @@
 ''' </summary>
 Partial Public Class clsPlanif
 
-    Private Function NewCommand(ByVal sSQL As String, ByVal ParamArray pValues() As String) As ADODB.Command
-        Dim oCmd As New ADODB.Command
-        oCmd.ActiveConnection = cnADO
-        oCmd.CommandText = sSQL
-        For Each sValue As String In pValues
-            oCmd.Parameters.Append(oCmd.CreateParameter(, ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(sValue)), sValue))
-        Next
-        Return oCmd
-    End Function
-
     ''' <summary>
     ''' Fills every field from the Planifications row, and Seq (columns Fichier, Export, Delais, as
     ''' Save and Execute read them) from its Sequences rows. NULL columns leave 0, "", False or
@@ -22,7 +12,7 @@ Partial Public Class clsPlanif
         Dim Rs As New ADODB.Recordset
         Try
             If Me.Code <> "" Then
-                Rs.Open(NewCommand("SELECT * FROM ""Planifications"" WHERE ""Code"" = ?", Me.Code), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+                Rs.Open(B1CrystalBox_Tools.NewCommand(cnADO, "SELECT * FROM ""Planifications"" WHERE ""Code"" = ?", Me.Code), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Rs.EOF Then
                     Rs.Close()
                     Throw New Exception("La planification n'existe pas dans la base de données !")
@@ -49,7 +39,7 @@ Partial Public Class clsPlanif
                 Me.Seq.Columns.Add("Fichier")
                 Me.Seq.Columns.Add("Export")
                 Me.Seq.Columns.Add("Delais")
-                Rs.Open(NewCommand("SELECT e.""CRFileCode"", s.""CRExportCode"", s.""Delays"" FROM ""Sequences"" s INNER JOIN ""CRExports"" e ON e.""Code"" = s.""CRExportCode"" WHERE s.""PlanifCode"" = ? ORDER BY s.""Code""", Me.Code), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+                Rs.Open(B1CrystalBox_Tools.NewCommand(cnADO, "SELECT e.""CRFileCode"", s.""CRExportCode"", s.""Delays"" FROM ""Sequences"" s INNER JOIN ""CRExports"" e ON e.""Code"" = s.""CRExportCode"" WHERE s.""PlanifCode"" = ? ORDER BY s.""Code""", Me.Code), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 While Not Rs.EOF
                     Me.Seq.Rows.Add(Rs.Fields("CRFileCode").Value.ToString, Rs.Fields("CRExportCode").Value.ToString, Rs.Fields("Delays").Value.ToString)
                     Rs.MoveNext()

@@ -11,11 +11,7 @@ Partial Public Class clsTask
         Dim Methode As String = "ExecuteTask(" & Me.Code & " - " & Me.Name & ") "
         Dim Rs As New ADODB.Recordset
         Try
-            Dim oCmd As New ADODB.Command
-            oCmd.ActiveConnection = cnADO
-            oCmd.CommandText = "SELECT ""Code"" FROM ""Planifications"" WHERE ""TaskCode"" = ? ORDER BY ""Code"""
-            oCmd.Parameters.Append(oCmd.CreateParameter(, ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(Me.Code)), Me.Code))
-            Rs.Open(oCmd, , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+            Rs.Open(B1CrystalBox_Tools.NewCommand(cnADO, "SELECT ""Code"" FROM ""Planifications"" WHERE ""TaskCode"" = ? ORDER BY ""Code""", Me.Code), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             While Not Rs.EOF
                 Dim sPlanifCode As String = Rs.Fields("Code").Value.ToString
                 Try

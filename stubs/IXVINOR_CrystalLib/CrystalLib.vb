@@ -192,8 +192,12 @@ Namespace IXVINOR_CrystalLib
         End Function
 
         Public Sub Preview() Implements ICrystalDefinition.ICrystalReport.Preview
+            ' As the report viewer does, a required parameter with no value is asked for.
+            For Each sName As String In _Params
+                If Not _Values.ContainsKey(sName) AndAlso Not _Optional(sName) Then _Values(sName) = InputBox(sName, "Paramètre du rapport")
+            Next
             Dim f As New Form With {.Text = "Aperçu", .Width = 640, .Height = 400}
-            f.Controls.Add(New DataGridView With {.Dock = DockStyle.Fill, .DataSource = GetRows(), .ReadOnly = True})
+            f.Controls.Add(New DataGridView With {.Dock = DockStyle.Fill, .DataSource = GetRows(), .ReadOnly = True, .AllowUserToAddRows = False})
             f.ShowDialog()
         End Sub
 

@@ -174,8 +174,7 @@ Namespace SAPbobsCOM
         End Function
 
         Public Function Add() As Integer
-            Try
-                _Comp.SetError(0, "")
+            Return _Comp.Attempt(Function()
                 ' A date of the header must be a date: an empty one is refused, as the DI API's Add does (its
                 ' fault with empty values that a second pass, an Update, works around).
                 For Each n As XmlNode In _Xml.SelectNodes("/BOM/BO/Documents/row/*")
@@ -190,42 +189,31 @@ Namespace SAPbobsCOM
                 _Comp.Run("INSERT INTO ""DI_DOCS"" (""ObjType"", ""DocEntry"", ""XML"") VALUES (?, ?, ?)", ObjType, iKey, GetAsXML)
                 _Comp._NewObjectKey = iKey.ToString
                 Return 0
-            Catch ex As Exception
-                Return _Comp.SetError(-1, ex.Message)
-            End Try
+            End Function)
         End Function
 
         ' Saves the document loaded by GetByKey (its content may come from Browser.ReadXml).
         Public Function Update() As Integer
-            Try
-                _Comp.SetError(0, "")
+            Return _Comp.Attempt(Function()
                 If _Key <> 0 Then Value("Documents", 0, "DocEntry") = _Key.ToString
                 Return Save()
-            Catch ex As Exception
-                Return _Comp.SetError(-1, ex.Message)
-            End Try
+            End Function)
         End Function
 
         ' Updates the saved document whose DocEntry the XML holds with that XML.
         Public Function UpdateFromXML(ByVal FileName As String) As Integer
-            Try
-                _Comp.SetError(0, "")
+            Return _Comp.Attempt(Function()
                 Load(FileName)
                 _Key = CInt(Val(Value("Documents", 0, "DocEntry")))
                 Return Save()
-            Catch ex As Exception
-                Return _Comp.SetError(-1, ex.Message)
-            End Try
+            End Function)
         End Function
 
         Public Function Cancel() As Integer
-            Try
-                _Comp.SetError(0, "")
+            Return _Comp.Attempt(Function()
                 Value("Documents", 0, "Cancelled") = BoYesNoEnum.tYES.ToString
                 Return Save()
-            Catch ex As Exception
-                Return _Comp.SetError(-1, ex.Message)
-            End Try
+            End Function)
         End Function
 
         Private Function Save() As Integer

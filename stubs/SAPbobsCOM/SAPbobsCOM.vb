@@ -157,6 +157,16 @@ Namespace SAPbobsCOM
             Return pCode
         End Function
 
+        ' Runs pBody with the last error cleared: its result, or -1 with the message when it throws.
+        Friend Function Attempt(ByVal pBody As Func(Of Integer)) As Integer
+            Try
+                SetError(0, "")
+                Return pBody()
+            Catch ex As Exception
+                Return SetError(-1, ex.Message)
+            End Try
+        End Function
+
         Public Function GetBusinessObject(ByVal Object1 As BoObjectTypes) As Object
             If Not Connected Then Throw New Exception("Vous n'êtes pas connecté à une société")
             Select Case Object1
@@ -362,14 +372,11 @@ Namespace SAPbobsCOM
         Public Property Name As String = ""
 
         Public Function Add() As Integer
-            Try
-                _Comp.SetError(0, "")
+            Return _Comp.Attempt(Function()
                 Code = _Comp.NextKey("OQCN", "CategoryId")
                 _Comp.Run("INSERT INTO ""OQCN"" (""CategoryId"", ""CatName"") VALUES (?, ?)", Code, Name)
                 Return 0
-            Catch ex As Exception
-                Return _Comp.SetError(-1, ex.Message)
-            End Try
+            End Function)
         End Function
     End Class
 
@@ -393,24 +400,18 @@ Namespace SAPbobsCOM
         End Function
 
         Public Function Add() As Integer
-            Try
-                _Comp.SetError(0, "")
+            Return _Comp.Attempt(Function()
                 InternalKey = _Comp.NextKey("OUQR", "IntrnalKey")
                 _Comp.Run("INSERT INTO ""OUQR"" (""IntrnalKey"", ""QCategory"", ""QName"", ""QString"") VALUES (?, ?, ?, ?)", InternalKey, QueryCategory, QueryDescription, Query)
                 Return 0
-            Catch ex As Exception
-                Return _Comp.SetError(-1, ex.Message)
-            End Try
+            End Function)
         End Function
 
         Public Function Update() As Integer
-            Try
-                _Comp.SetError(0, "")
+            Return _Comp.Attempt(Function()
                 _Comp.Run("UPDATE ""OUQR"" SET ""QName"" = ?, ""QString"" = ? WHERE ""IntrnalKey"" = ? AND ""QCategory"" = ?", QueryDescription, Query, InternalKey, QueryCategory)
                 Return 0
-            Catch ex As Exception
-                Return _Comp.SetError(-1, ex.Message)
-            End Try
+            End Function)
         End Function
     End Class
 
@@ -448,26 +449,20 @@ Namespace SAPbobsCOM
         End Function
 
         Public Function Add() As Integer
-            Try
-                _Comp.SetError(0, "")
+            Return _Comp.Attempt(Function()
                 Index = _Comp.NextKey("CSHS", "IndexID")
                 _Comp.Run("INSERT INTO ""CSHS"" (""IndexID"", ""FormID"", ""ItemID"", ""ColID"", ""ActionT"", ""QueryId"", ""Refresh"", ""FieldID"", ""FrceRfrsh"", ""ByField"") VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
                           Index, FormID, ItemID, ColumnID, CInt(Action), QueryID, YN(Refresh), FieldID, YN(ForceRefresh), YN(ByField))
                 Return 0
-            Catch ex As Exception
-                Return _Comp.SetError(-1, ex.Message)
-            End Try
+            End Function)
         End Function
 
         Public Function Update() As Integer
-            Try
-                _Comp.SetError(0, "")
+            Return _Comp.Attempt(Function()
                 _Comp.Run("UPDATE ""CSHS"" SET ""FormID"" = ?, ""ItemID"" = ?, ""ColID"" = ?, ""ActionT"" = ?, ""QueryId"" = ?, ""Refresh"" = ?, ""FieldID"" = ?, ""FrceRfrsh"" = ?, ""ByField"" = ? WHERE ""IndexID"" = ?",
                           FormID, ItemID, ColumnID, CInt(Action), QueryID, YN(Refresh), FieldID, YN(ForceRefresh), YN(ByField), Index)
                 Return 0
-            Catch ex As Exception
-                Return _Comp.SetError(-1, ex.Message)
-            End Try
+            End Function)
         End Function
     End Class
 
@@ -531,8 +526,7 @@ Namespace SAPbobsCOM
         Public ReadOnly Property Recipients As New Recipients
 
         Public Function Add() As Integer
-            Try
-                _Comp.SetError(0, "")
+            Return _Comp.Attempt(Function()
                 Dim lUsers As New List(Of Integer)
                 For Each l As String() In Recipients._Lines
                     If l(0) = "" OrElse l(2) <> "Y" Then Continue For
@@ -548,9 +542,7 @@ Namespace SAPbobsCOM
                     _Comp.Run("INSERT INTO ""OAIB"" (""AlertCode"", ""UserSign"", ""Opened"", ""RecDate"") VALUES (?, ?, 'N', CURRENT_TIMESTAMP)", iCode, iUser)
                 Next
                 Return 0
-            Catch ex As Exception
-                Return _Comp.SetError(-1, ex.Message)
-            End Try
+            End Function)
         End Function
     End Class
 

@@ -40,8 +40,7 @@ Namespace SAPbobsCOM
         End Function
 
         Public Function Add() As Integer
-            Try
-                _Comp.SetError(0, "")
+            Return _Comp.Attempt(Function()
                 Dim sTable As String = """@" & TableName.Replace("""", """""") & """"
                 If TableType = BoUTBTableType.bott_MasterDataLines Then
                     _Comp.Run("CREATE TABLE " & sTable & " (""Code"" varchar(50) NOT NULL, ""LineId"" integer NOT NULL, PRIMARY KEY (""Code"", ""LineId""))")
@@ -50,9 +49,7 @@ Namespace SAPbobsCOM
                 End If
                 _Comp.Run("INSERT INTO ""OUTB"" (""TableName"", ""Descr"", ""ObjectType"") VALUES (?, ?, ?)", TableName, TableDescription, CInt(TableType))
                 Return 0
-            Catch ex As Exception
-                Return _Comp.SetError(-1, ex.Message)
-            End Try
+            End Function)
         End Function
     End Class
 
@@ -69,8 +66,7 @@ Namespace SAPbobsCOM
         Public Property LinkedUDO As String = ""
 
         Public Function Add() As Integer
-            Try
-                _Comp.SetError(0, "")
+            Return _Comp.Attempt(Function()
                 Dim sTable As String = TableName
                 If Not sTable.StartsWith("@") AndAlso _Comp.Run("SELECT 1 FROM ""OUTB"" WHERE ""TableName"" = ?", sTable).Rows.Count > 0 Then sTable = "@" & sTable
                 Dim sSize As Integer = If(EditSize > 0, EditSize, If(Size > 0, Size, 10))
@@ -91,9 +87,7 @@ Namespace SAPbobsCOM
                     _Comp.Run("CREATE OR REPLACE VIEW """ & sView.Replace("""", """""") & """ AS SELECT * FROM """ & sTable.Replace("""", """""") & """")
                 End If
                 Return 0
-            Catch ex As Exception
-                Return _Comp.SetError(-1, ex.Message)
-            End Try
+            End Function)
         End Function
     End Class
 
@@ -136,8 +130,7 @@ Namespace SAPbobsCOM
         End Function
 
         Public Function Add() As Integer
-            Try
-                _Comp.SetError(0, "")
+            Return _Comp.Attempt(Function()
                 For Each sTable As String In _ChildTables.Prepend(TableName)
                     If _Comp.Run("SELECT 1 FROM ""OUTB"" WHERE ""TableName"" = ?", sTable).Rows.Count = 0 Then Return _Comp.SetError(-1, "Table utilisateur introuvable : " & sTable)
                 Next
@@ -146,9 +139,7 @@ Namespace SAPbobsCOM
                     _Comp.Run("INSERT INTO ""UDO1"" (""Code"", ""SonNum"", ""TableName"") VALUES (?, ?, ?)", Code, i + 1, _ChildTables(i))
                 Next
                 Return 0
-            Catch ex As Exception
-                Return _Comp.SetError(-1, ex.Message)
-            End Try
+            End Function)
         End Function
     End Class
 
