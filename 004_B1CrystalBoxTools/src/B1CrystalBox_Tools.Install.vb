@@ -152,16 +152,13 @@ Partial Public Class B1CrystalBox_Tools
         Dim rs As New ADODB.Recordset
         Try
             If pExportCode = -1 Then
-                rs.Open("SELECT ""Email"", ""NotifE_Mail"", ""NotifE_MailCC"", ""NotifE_MailCCi"" FROM ""ExternalEmails"" ORDER BY ""Email""", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+                rs.Open("SELECT ""Email"", COALESCE(""NotifE_Mail"", 0) AS ""NotifE_Mail"", COALESCE(""NotifE_MailCC"", 0) AS ""NotifE_MailCC"", COALESCE(""NotifE_MailCCi"", 0) AS ""NotifE_MailCCi"" FROM ""ExternalEmails"" ORDER BY ""Email""", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             Else
-                rs.Open(NewCommand(cnADO, "SELECT x.""Email"", u.""NotifE_Mail"", u.""NotifE_MailCC"", u.""NotifE_MailCCi"" FROM ""ExternalEmails"" x LEFT JOIN ""CRUsers"" u ON u.""E_Mail"" = x.""Email"" AND u.""CRExportCode"" = ? ORDER BY x.""Email""", pExportCode.ToString), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+                rs.Open(NewCommand(cnADO, "SELECT x.""Email"", COALESCE(u.""NotifE_Mail"", 0) AS ""NotifE_Mail"", COALESCE(u.""NotifE_MailCC"", 0) AS ""NotifE_MailCC"", COALESCE(u.""NotifE_MailCCi"", 0) AS ""NotifE_MailCCi"" FROM ""ExternalEmails"" x LEFT JOIN ""CRUsers"" u ON u.""E_Mail"" = x.""Email"" AND u.""CRExportCode"" = ? ORDER BY x.""Email""", pExportCode.ToString), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             End If
             pGrid.Rows.Clear()
             While Not rs.EOF
-                pGrid.Rows.Add(rs.Fields("Email").Value.ToString _
-                               , Not IsDBNull(rs.Fields("NotifE_Mail").Value) AndAlso CBool(rs.Fields("NotifE_Mail").Value) _
-                               , Not IsDBNull(rs.Fields("NotifE_MailCC").Value) AndAlso CBool(rs.Fields("NotifE_MailCC").Value) _
-                               , Not IsDBNull(rs.Fields("NotifE_MailCCi").Value) AndAlso CBool(rs.Fields("NotifE_MailCCi").Value))
+                pGrid.Rows.Add(rs.Fields("Email").Value.ToString, CBool(rs.Fields("NotifE_Mail").Value), CBool(rs.Fields("NotifE_MailCC").Value), CBool(rs.Fields("NotifE_MailCCi").Value))
                 rs.MoveNext()
             End While
             rs.Close()
