@@ -310,6 +310,8 @@ Public Class ProgramTests
         Using smtp As New SmtpReceiver
             ' The window copies the viewer's SMTP settings into ParamsSMTP as it opens.
             GlobalSaveSetting(App, "Params", "tServeurSMTP", "127.0.0.1:" & smtp.Port)
+            ' A second task, below the one made here: saves under the first must not load it.
+            Call New clsTask("", AdocnParams, enExecMode.Win) With {.Name = "Tache B"}.Save()
             Dim f As New frmPlanif
             AnswerDialogs(Sub() f.Show())
             Dim tv As TreeView = P(f, "tvTache")
@@ -350,13 +352,14 @@ Public Class ProgramTests
             P(f, "cbPrinter").Text = "Bureau"
             P(f, "mtbNbPrint").Text = "2"
             Assert.Empty(Click(f, "bAttachmentAdd", Dlg(Path.Combine(Dir, "annexe.txt"))))
+            P(f, "cbIfRow").Checked = True
             P(f, "cbScriptOnSuccess").Checked = True
             P(f, "tbScriptOnSuccess").Text = "UPDATE ""OUSR"" SET ""Locked"" = 'Y' WHERE ""USER_CODE"" = 'user2'"
             Assert.Empty(Click(f, "bEnr"))
             Dim sExport As String = tv.SelectedNode.Name
             Assert.Empty(Sel(tv, sTask))
             Assert.Empty(Sel(tv, sExport))
-            Assert.Equal({"utilisateurs.pdf", "N", "True", "1"}, {P(f, "tbFicName").Text, gParams.Rows(0).Cells(1).Value, CStr(CBool(gUsers.Rows(1).Cells(3).Value)), CStr(CType(P(f, "lvExpAttachment"), ListView).Items.Count)})
+            Assert.Equal({"utilisateurs.pdf", "N", "True", "True", "1"}, {P(f, "tbFicName").Text, gParams.Rows(0).Cells(1).Value, CStr(gUsers.Rows(1).Cells(3).Value), CStr(P(f, "cbIfRow").Checked), CStr(CType(P(f, "lvExpAttachment"), ListView).Items.Count)})
             Assert.Equal({"Exécution terminée"}, Click(f, "bExe"))
             Assert.Equal({"USER_CODE;E_Mail", "user1;user1@example.com", "user2;user2@example.com"}, File.ReadAllLines(Path.Combine(Dir, "out", "utilisateurs.pdf")))
             Assert.True({"user1@example.com", "externe@test.local", "annexe.txt"}.All(AddressOf smtp.Messages.Single.Contains))

@@ -394,6 +394,15 @@ Partial Public Class frmPlanif
     End Try
   End Sub
 
+  ''' <summary>
+  ''' The hour is meant to be centred (TextAlign), which Mono does not draw: a click on the middle
+  ''' of the box lands past the mask, where nothing can be typed. The caret is brought back to the
+  ''' first free position of the mask.
+  ''' </summary>
+  Private Sub mtbHour2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mtbHour2.Click
+    Me.mtbHour2.Select(Math.Min(Me.mtbHour2.SelectionStart, Me.mtbHour2.MaskedTextProvider.LastAssignedPosition + 1), 0)
+  End Sub
+
   Private Sub cbUnitValue1_DropDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbUnitValue1.DropDown
     Try
       B1_CrystalBox_Tools.B1CrystalBox_Tools.cbUnitValue1_DropDown(Me.cbUnitValue1, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.Win)

@@ -88,7 +88,7 @@ Partial Public Class frmPlanif
 
                     tbExportName.Text = rsAuto.Item("Name")
 
-                    If Not rsAuto.Item("IfRow") Then
+                    If Not CBool(rsAuto.Item("IfRow")) Then
                         cbIfRow.Checked = False
                     Else
                         cbIfRow.Checked = True
@@ -225,10 +225,10 @@ suiteP:
                         For Each row As DataGridViewRow In dgvUsersSAP.Rows
 
                             If row.Cells(0).Value = rsAuto.Item("UserSAP").ToString Then
-                                row.Cells(2).Value = rsAuto.Item("NotifSAP")
-                                row.Cells(3).Value = rsAuto.Item("NotifE_Mail")
-                                row.Cells(4).Value = rsAuto.Item("NotifE_MailCC")
-                                row.Cells(5).Value = rsAuto.Item("NotifE_MailCCi")
+                                row.Cells(2).Value = CBool(rsAuto.Item("NotifSAP"))
+                                row.Cells(3).Value = CBool(rsAuto.Item("NotifE_Mail"))
+                                row.Cells(4).Value = CBool(rsAuto.Item("NotifE_MailCC"))
+                                row.Cells(5).Value = CBool(rsAuto.Item("NotifE_MailCCi"))
                                 GoTo suiteU
                             End If
 
