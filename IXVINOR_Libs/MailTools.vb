@@ -72,7 +72,11 @@ Namespace MG2S_Mail
         End Function
 
         Public Sub Release()
-            If _Message IsNot Nothing Then _Message.Dispose()
+            If _Message IsNot Nothing Then
+                ' Closes the attachments' files (Mono's MailMessage.Dispose leaves them open).
+                _Message.Attachments.Dispose()
+                _Message.Dispose()
+            End If
             _Message = Nothing
             If _Client IsNot Nothing Then _Client.Dispose()
             _Client = Nothing

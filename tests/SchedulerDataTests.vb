@@ -67,10 +67,19 @@ Public Class SchedulerDataTests
         oCn.Execute("DROP SCHEMA IF EXISTS ""MG2S_CrystalParams"" CASCADE")
         oCn.Close()
 
-        Dim first As ADODB.Connection = Nothing, second As ADODB.Connection = Nothing
-        Dim said = AnswerDialogs(Sub() first = ConnectDBParams(),
-                                 Sub(f) If TypeOf f Is frmPlanifCnxSQL Then CType(f.Controls.Find("Button1", True)(0), Button).PerformClick(),
-                                 DialogResult.Yes)
+        Dim first As ADODB.Connection = Nothing, second As ADODB.Connection = Nothing, sLogin As String = "inconnu"
+        Dim Answer As Action(Of Form) = Sub(f)
+                                            If Not TypeOf f Is frmPlanifCnxSQL Then Return
+                                            f.Controls.Find("tbLog", True)(0).Text = sLogin
+                                            CType(f.Controls.Find("Button1", True)(0), Button).PerformClick()
+                                        End Sub
+        ' A login the server refuses: nothing is created, and the start says so.
+        Dim said = AnswerDialogs(Sub() first = ConnectDBParams(), Answer, DialogResult.Yes)
+        Assert.Equal({"La base de paramétrage pour le planificateur de Crystal Report n'est pas créée." & vbCrLf & "Voulez-vous la créer ?",
+                      "La base de données ne s'est pas créée !"}, said)
+        Assert.Null(first)
+        sLogin = "b1"
+        said = AnswerDialogs(Sub() first = ConnectDBParams(), Answer, DialogResult.Yes)
         Assert.Equal({"La base de paramétrage pour le planificateur de Crystal Report n'est pas créée." & vbCrLf & "Voulez-vous la créer ?",
                       "La base de paramétrage a été créée."}, said)
         Assert.NotNull(first)
@@ -284,6 +293,11 @@ Public Class SchedulerDataTests
         Assert.Equal(String.Join(",", IXVINOR_ClassLib.Printers.GetPrintersList.Prepend("")), Values(cb2))
         Dim ex = Assert.Throws(Of Exception)(Sub() cbUnitValue1_DropDown(cb1, CType(7, enFormManager)))
         Assert.Equal("InitUnitValue1 (7) : Le type de système de l'application n'est pas défini !", ex.Message)
+        ' A selected node with no export row below it: three empty strings.
+        Dim gTree = SapGrid("Tache")
+        gTree.Rows.AddTreeRow(0, False)
+        gTree.Rows.SelectedRows.Add(0)
+        Assert.Equal({"", "", ""}, CodesChildrenSelected(gTree))
 
         Dim oParams As New clsParamsRPT("", Nothing)
         ParamsRPTToClsParams(SapGrid("P,V", {"Client", "C1"}, {"Date", "01/02/2027"}), oParams, enFormManager.SAP)

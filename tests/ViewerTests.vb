@@ -109,6 +109,8 @@ Public Class ViewerTests
             Assert.Contains("To: compta@test.local", smtp.Messages.Single)
             Assert.Contains("name=ventes.pdf", smtp.Messages.Single)
             Assert.Contains(Convert.ToBase64String(File.ReadAllBytes(CrystalBox_Viewer.ExportedFile)), smtp.Messages.Single)
+            ' Mailed again: the file of the first mail's attachment was closed.
+            Assert.Equal(CrystalBox_Viewer.enExportStatut.OK, CrystalBox_Viewer.DoExport(Rpt & Logon & " /setparm:Client=C2 /mailto:compta@test.local", False))
         End Using
     End Sub
 

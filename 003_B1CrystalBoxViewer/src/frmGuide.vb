@@ -4,7 +4,7 @@ Public Class frmGuide
 
     Private Const Guide As String =
         "UTILISATION EN LIGNE DE COMMANDE" & vbCrLf & vbCrLf &
-        "    B1-CrystalBox.exe ""chemin\rapport.rpt"" /option:valeur /option:valeur ..." & vbCrLf & vbCrLf &
+        "    B1CrystalBox.exe ""chemin\rapport.rpt"" /option:valeur /option:valeur ..." & vbCrLf & vbCrLf &
         "Le fichier du rapport vient en premier (entre guillemets s'il contient des espaces), puis les options." & vbCrLf &
         "Une valeur va jusqu'au ""/"" suivant." & vbCrLf & vbCrLf &
         "CONNEXION (sinon celle des paramètres, si ""Remplacer les informations de connexion"" est coché)" & vbCrLf &
@@ -29,10 +29,10 @@ Public Class frmGuide
         "    /ifrow                 rien n'est imprimé, exporté ni envoyé si le rapport n'a aucune ligne" & vbCrLf &
         "    /debug                 affiche chaque paramètre lu (à n'utiliser que devant l'écran)" & vbCrLf & vbCrLf &
         "EXEMPLES" & vbCrLf &
-        "    B1-CrystalBox.exe ""C:\Rapports\Facture.rpt"" /mode:B1H /setserver:hana:30015 /setdb:SBODEMO" & vbCrLf &
+        "    B1CrystalBox.exe ""C:\Rapports\Facture.rpt"" /mode:B1H /setserver:hana:30015 /setdb:SBODEMO" & vbCrLf &
         "        /setlogin:SYSTEM /setpassword:secret /setparm:DocNum=125 /exportto:""C:\Exports\Facture 125.pdf""" & vbCrLf &
-        "    B1-CrystalBox.exe ""C:\Rapports\Relances.rpt"" /setparm:Client=C001 /ifrow /mailto:compta@societe.com" & vbCrLf &
-        "    B1-CrystalBox.exe ""C:\Rapports\Etiquettes.rpt"" /setparm:Lot=L12 /printto:\\serveur\Zebra /nb:2"
+        "    B1CrystalBox.exe ""C:\Rapports\Relances.rpt"" /setparm:Client=C001 /ifrow /mailto:compta@societe.com" & vbCrLf &
+        "    B1CrystalBox.exe ""C:\Rapports\Etiquettes.rpt"" /setparm:Lot=L12 /printto:\\serveur\Zebra /nb:2"
 
     Public Sub New()
         Me.Text = "Guide d'utilisation"

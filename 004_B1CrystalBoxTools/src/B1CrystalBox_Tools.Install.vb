@@ -61,7 +61,8 @@ Partial Public Class B1CrystalBox_Tools
     ''' <summary>
     ''' Creates the schema MG2S_CrystalParams and its tables when they are absent, connected to the
     ''' server only. The "Cnx" row 1 is created empty, so saving the connection settings can update
-    ''' it. Returns True when the schema is in place.
+    ''' it. Returns True when the schema is in place, False when it is not (or the server can't be
+    ''' reached).
     ''' </summary>
     Public Shared Function CheckInstall() As Boolean
         Dim cn As ADODB.Connection = Nothing
@@ -75,7 +76,7 @@ Partial Public Class B1CrystalBox_Tools
             End If
             Return ParamsTablesExist(cn)
         Catch ex As Exception
-            Throw New Exception("CheckInstall : " & ex.Message)
+            Return False
         Finally
             If cn IsNot Nothing Then cn.Close()
         End Try

@@ -717,7 +717,7 @@ Partial Public Class B1CrystalBox_Tools
 
             ' The search starts at the first selected row and walks down to the first leaf, so
             ' selecting a parent node returns its first child export.
-            For i As Integer = pTreeView.Rows.SelectedRows.Item(0, SAPbouiCOM.BoOrderType.ot_SelectionOrder) To pTreeView.Rows.Count
+            For i As Integer = pTreeView.Rows.SelectedRows.Item(0, SAPbouiCOM.BoOrderType.ot_SelectionOrder) To pTreeView.Rows.Count - 1
                 If pTreeView.Rows.IsLeaf(i) Then
                     res(0) = pTreeView.DataTable.GetValue(4, pTreeView.GetDataTableRowIndex(i))
                     res(1) = pTreeView.DataTable.GetValue(5, pTreeView.GetDataTableRowIndex(i))
