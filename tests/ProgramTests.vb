@@ -389,14 +389,17 @@ Public Class ProgramTests
                 If m(0) = "Chaque semaine" Then
                     P(f, "cbSeq").Checked = True
                     Dim g As DataGridView = P(f, "dgvSeq"), r As DataGridViewRow = g.Rows(g.Rows.Add())
-                    r.Cells(0).Value = CInt(sFile.Substring(1))
-                    r.Cells(1).Value = CInt(sExport.Substring(1))
+                    ' As Mono's grid leaves a file and an export picked: the names shown.
+                    Assert.Empty(AnswerDialogs(Sub()
+                                                   r.Cells(0).Value = "utilisateurs.rpt"
+                                                   r.Cells(1).Value = "Utilisateurs"
+                                               End Sub))
                     r.Cells(2).Value = "5"
                 End If
                 Assert.Empty(Click(f, "bEnr"))
                 Assert.Contains(m(1), tv.Nodes(sTask).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
             Next
-            Assert.Equal(1L, CLng(Sql("SELECT COUNT(*) FROM ""Sequences""")))
+            Assert.Equal(sExport.Substring(1) & "|5", Sql("SELECT string_agg(""CRExportCode"" || '|' || ""Delays"", ',') FROM ""Sequences"""))
             ' Update, run, "Exécuter tous" (a hidden button).
             Assert.Empty(Sel(tv, sTask))
             P(f, "tbTasksName").Text = "Envoi des utilisateurs (modifiée)"

@@ -179,6 +179,7 @@ Public Class SchedulerRunTests
     <Fact>
     Public Sub ADueScheduleRunsItsSequenceInOrderAndANotDueOneNothing()
         Dim c = NewTask({"E1", "E2", "E3"}, {"E3", "E2"})
+        Sql("UPDATE ""Sequences"" SET ""Delays"" = 2 WHERE ""CRExportCode"" = ?", c(4))
         Dim Planif = Function()
                          Dim p As New clsPlanif(c(5).ToString, AdocnParams, Win)
                          p.Load()
@@ -187,6 +188,8 @@ Public Class SchedulerRunTests
                      End Function
         Dim sRun As String = Planif()
         Assert.Equal("E3,E2", Journal())
+        ' E2 starts after E3's delay: its log comes at least 2 s after E3's.
+        Assert.True(CDbl(Sql("SELECT EXTRACT(EPOCH FROM MAX(""ExportDateTime"") - MIN(""ExportDateTime"")) FROM ""Logs"" WHERE ""CRExportCode"" IN (?, ?)", c(3), c(4))) >= 2)
         Assert.EndsWith("|NULL", sRun)
         Assert.InRange(CDate(sRun.Split("|"c)(0)), Now.AddMinutes(-1), Now)
         Assert.Equal(sRun, Planif())

@@ -56,11 +56,66 @@ Partial Public Class frmPlanif
     ' Event Bouton Export.
     Private Sub dgvSeq_CellValueChanged(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvSeq.CellValueChanged
         Try
+            CodeDgvSeq(e.RowIndex, e.ColumnIndex)
             initExportDgvSeq(e.RowIndex, e.ColumnIndex)
         Catch ex As Exception
             MsgBox("dgvSeq_CellValueChanged : " & ex.Message)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Under Mono the file picked on the new row is stored after CellValueChanged (raised while the
+    ''' cell is still empty), so the export list of the row is filled when its export cell is opened.
+    ''' </summary>
+    Private Sub dgvSeq_CellBeginEdit(sender As Object, e As System.Windows.Forms.DataGridViewCellCancelEventArgs) Handles dgvSeq.CellBeginEdit
+        Try
+            If e.ColumnIndex = 1 Then CodeDgvSeq(e.RowIndex, 0)
+            CodeDgvSeq(e.RowIndex, e.ColumnIndex)
+        Catch ex As Exception
+            MsgBox("dgvSeq_CellBeginEdit : " & ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Mono's combo editor opens on the first item of its list: the cell's own item is selected.
+    ''' </summary>
+    Private Sub dgvSeq_EditingControlShowing(sender As Object, e As System.Windows.Forms.DataGridViewEditingControlShowingEventArgs) Handles dgvSeq.EditingControlShowing
+        Dim rList As DataRow = ListRowDgvSeq(dgvSeq.CurrentCell.RowIndex, dgvSeq.CurrentCell.ColumnIndex, "Code", Nothing)
+        If rList IsNot Nothing AndAlso TypeOf e.Control Is ComboBox Then CType(e.Control, ComboBox).SelectedValue = rList("Code")
+    End Sub
+
+    ''' <summary>
+    ''' Mono's combo cell keeps the text picked (the Name shown) as its value, and reads the next pick
+    ''' with the converter of its value's type: its value is set to the Code of that name (or code) as
+    ''' a String, which raises CellValueChanged again.
+    ''' </summary>
+    Private Sub CodeDgvSeq(ByVal iRow As Integer, ByVal iCol As Integer)
+        Dim rList As DataRow = If(ListRowDgvSeq(iRow, iCol, "Name", Nothing), ListRowDgvSeq(iRow, iCol, "Code", Nothing))
+        If rList IsNot Nothing AndAlso Not rList("Code").ToString.Equals(dgvSeq.Rows(iRow).Cells(iCol).Value) Then dgvSeq.Rows(iRow).Cells(iCol).Value = rList("Code").ToString
+    End Sub
+
+    ''' <summary>
+    ''' Mono's combo cell shows its value: the Name of its Code is shown instead.
+    ''' </summary>
+    Private Sub dgvSeq_CellFormatting(sender As Object, e As System.Windows.Forms.DataGridViewCellFormattingEventArgs) Handles dgvSeq.CellFormatting
+        Dim rList As DataRow = ListRowDgvSeq(e.RowIndex, e.ColumnIndex, "Code", e.Value)
+        If rList IsNot Nothing Then e.Value = rList("Name") : e.FormattingApplied = True
+    End Sub
+
+    ''' <summary>
+    ''' The row of a combo cell's list (files or exports) whose pColumn reads pValue (by default the
+    ''' cell's value), or Nothing.
+    ''' </summary>
+    Private Function ListRowDgvSeq(ByVal iRow As Integer, ByVal iCol As Integer, ByVal pColumn As String, ByVal pValue As Object) As DataRow
+        If iRow < 0 OrElse iCol < 0 Then Return Nothing
+        Dim cbcDgv As DataGridViewComboBoxCell = TryCast(dgvSeq.Rows(iRow).Cells(iCol), DataGridViewComboBoxCell)
+        If cbcDgv IsNot Nothing AndAlso TypeOf cbcDgv.DataSource Is DataTable Then
+            For Each rList As DataRow In CType(cbcDgv.DataSource, DataTable).Rows
+                If rList(pColumn).ToString = Convert.ToString(If(pValue, cbcDgv.Value)) Then Return rList
+            Next
+        End If
+        Return Nothing
+    End Function
 
     ' Bouton Export sur les lignes.
     Private Sub initExportDgvSeq(ByVal iRow As Integer, ByVal iCol As Integer)

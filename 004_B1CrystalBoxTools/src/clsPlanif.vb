@@ -315,8 +315,8 @@ Public Class clsPlanif
                             Dim ex As clsExport = Nothing
                             Dim ExportCode As String
                             Dim i As Integer
-                            ' Exports run in the order of the Seq rows. The "Delais" column is not
-                            ' read in this loop.
+                            ' Exports run in the order of the Seq rows, each followed by the wait
+                            ' of its "Delais" column (in seconds).
                             For i = 0 To Me.Seq.Rows.Count - 1
                                 ExportCode = Me.Seq.Rows(i)("Export").ToString
                                 AddLog(Methode, "Récupération de l'export n°" & ExportCode, En_LogDetail.Detail)
@@ -339,6 +339,7 @@ Public Class clsPlanif
                                 ' Set even when the export just failed, because it sits after the
                                 ' Try block.
                                 isExport = True
+                                Threading.Thread.Sleep(Math.Max(0, CInt(Val(Me.Seq.Rows(i)("Delais").ToString))) * 1000)
                             Next
                         Else
                             isExport = ExecuteFiles()
