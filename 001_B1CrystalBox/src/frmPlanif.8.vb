@@ -65,7 +65,8 @@ Partial Public Class frmPlanif
 
     ''' <summary>
     ''' Under Mono the file picked on the new row is stored after CellValueChanged (raised while the
-    ''' cell is still empty), so the export list of the row is filled when its export cell is opened.
+    ''' cell is still empty), so the export list of the row is filled when its export cell is opened;
+    ''' the value of the cell opened is made a String code first (see CodeDgvSeq).
     ''' </summary>
     Private Sub dgvSeq_CellBeginEdit(sender As Object, e As System.Windows.Forms.DataGridViewCellCancelEventArgs) Handles dgvSeq.CellBeginEdit
         Try
