@@ -147,6 +147,27 @@ Public Class ViewerTests
         Assert.Equal("Appel de DoPreview impossible en mode service.", CrystalBox_Viewer.LastErrorString)
     End Sub
 
+    ''' <summary>Stored server and base (applied with pLogin when pReplace), with pLogin as the stored login.</summary>
+    Private Shared Sub StoredLogon(ByVal pLogin As String, Optional ByVal pReplace As Boolean = True)
+        CrystalBox_Viewer.Params.SQL_REPLACECON = pReplace
+        CrystalBox_Viewer.Params.SQL_AuthWin = False
+        CrystalBox_Viewer.Params.SQL_SERVER = "127.0.0.1:" & Port
+        CrystalBox_Viewer.Params.SQL_DB = "viewertests"
+        CrystalBox_Viewer.Params.SQL_LOGIN = pLogin
+        CrystalBox_Viewer.Params.SQL_PASSWORD(App & "K.²") = pLogin
+    End Sub
+
+    <Fact>
+    Public Sub AuthwinAloneLogsOnTrustedToTheStoredServerAndBase()
+        ' The stored server and base are not applied by themselves; a stored login (one the server doesn't know) gives way to /authwin.
+        For Each sLogin As String In {"", "inconnu"}
+            StoredLogon(sLogin, False)
+            Dim sOut As String = Path.Combine(Dir, "authwin" & sLogin & ".pdf")
+            Assert.Equal(CrystalBox_Viewer.enExportStatut.OK, CrystalBox_Viewer.DoExport(Rpt & "/authwin /setparm:Client=C1 /exportto:""" & sOut & """", False))
+            Assert.Equal({"client;montant", "C1;10", "C1;25"}, File.ReadAllLines(sOut))
+        Next
+    End Sub
+
     <Fact>
     Public Sub ApplySetReadsQuotedValuesBothSignsAndStopsOnUnknownParameter()
         Dim sRules As String = """" & Path.Combine(Dir, "regles.rpt").Replace("/", "\") & """ " & Logon

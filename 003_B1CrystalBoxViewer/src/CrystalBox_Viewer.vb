@@ -158,10 +158,10 @@ Partial Public Class CrystalBox_Viewer
             If sLg = "" Then sLg = Params.SQL_LOGIN
             If sPw = "" Then sPw = Params.SQL_PASSWORD(_K)
             If Params.SQL_SERVER <> "" AndAlso Params.SQL_DB <> "" Then
-                If sLg <> "" Then
+                If sLg <> "" AndAlso Not BoolAuthWin Then
                     pReport.setLogon(Params.SQL_SERVER, Params.SQL_DB, sLg, sPw, ModeCnx)
                 Else
-                    If BoolAuthWin Then pReport.setTrustedLogon(sSvr, sDb, True)
+                    If BoolAuthWin Then pReport.setTrustedLogon(Params.SQL_SERVER, Params.SQL_DB, True)
                 End If
             Else
                 If sLg <> "" Then
