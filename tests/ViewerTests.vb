@@ -142,6 +142,14 @@ Public Class ViewerTests
         Finally
             RemoveHandler CrystalBox_Viewer.Preview_Ended, h
         End Try
+        ' In auto mode an empty command stands for the process command line: the file given is previewed with the stored logon.
+        CrystalBox_Viewer.Init(CrystalBox_Viewer.enRunMode.ModeAuto)
+        StoredLogon("b1")
+        File.WriteAllText(Path.Combine(Dir, "tous.rpt"), "SELECT client, montant FROM ventes")
+        Assert.Equal(CrystalBox_Viewer.enExportStatut.OK, CrystalBox_Viewer.DoPreview(Path.Combine(Dir, "tous.rpt"), ""))
+        Dim fAuto As Form = Nothing
+        Assert.Equal(3, PreviewRows(fAuto))
+        fAuto.Invoke(Sub() fAuto.Close())
         CrystalBox_Viewer.Init(CrystalBox_Viewer.enRunMode.ModeService)
         Assert.Equal(CrystalBox_Viewer.enExportStatut.FAILED, CrystalBox_Viewer.DoPreview("", Rpt & Logon & " /setparm:Client=C1"))
         Assert.Equal("Appel de DoPreview impossible en mode service.", CrystalBox_Viewer.LastErrorString)

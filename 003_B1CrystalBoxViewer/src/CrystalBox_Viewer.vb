@@ -232,10 +232,10 @@ Partial Public Class CrystalBox_Viewer
     Public Shared Function DoPreview(Optional ByVal pFileName As String = "", Optional ByVal pCommand As String = "") As enExportStatut
         Dim pReport As GarreVik.ICrystalDefinition.ICrystalReport, oFrmPreview As frmPreview
 
-        ' This test runs before the empty default is replaced. In auto mode, an empty pCommand
-        ' therefore counts as different from Command unless the process command line is empty too.
+        ' In auto mode only the process command line may be previewed; an empty pCommand stands
+        ' for it.
         If _RunMode = enRunMode.ModeService OrElse _
-           ((_RunMode = enRunMode.ModeAuto) AndAlso (pCommand <> Command)) Then
+           ((_RunMode = enRunMode.ModeAuto) AndAlso (pCommand <> "" AndAlso pCommand <> Command)) Then
             _LastErrorString = "Appel de DoPreview impossible en mode service."
             Return enExportStatut.FAILED
         End If
