@@ -249,7 +249,15 @@ Partial Public Class CrystalBox_Viewer
         If sModelFileName.IndexOf("/") > 0 Then sModelFileName = sModelFileName.Substring(0, sModelFileName.IndexOf("/")).Trim
         If sModelFileName.StartsWith("""") Then sModelFileName = sModelFileName.Substring(1, sModelFileName.Length - 2)
         pReport = ReportDef.loadreport(sModelFileName)
-        If Not ApplySet(pReport, pCommand) Then Return enExportStatut.FAILED
+        Try
+            If Not ApplySet(pReport, pCommand) Then
+                pReport.Dispose()
+                Return enExportStatut.FAILED
+            End If
+        Catch ex As System.Exception
+            pReport.Dispose()
+            Throw
+        End Try
 
         oFrmPreview = New frmPreview
         oFrmPreview.report = pReport

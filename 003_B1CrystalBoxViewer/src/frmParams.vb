@@ -118,6 +118,7 @@ Public Class frmParams
                     Throw New Exception(oEmail.LastErrorString)
                 End If
             Catch ex As Exception
+                oEmail.Release()
                 Throw
             End Try
         Catch ex As Exception
