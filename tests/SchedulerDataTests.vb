@@ -258,6 +258,16 @@ Public Class SchedulerDataTests
         Dim oReceivers As New clsReceivers("", Cn())
         ExternalEmailsToClsReceivers(oGrid, oReceivers, enFormManager.Win)
         Assert.Equal({sMail2}, oReceivers.htEmailsValues.Keys.Cast(Of String))
+
+        ' Saving the address for another export keeps it on the first one.
+        Dim iExport2 As Integer = NewExport(NewFile(NewTask()), "Export mails 2")
+        Dim gUsers As New DataGridView With {.AllowUserToAddRows = False}
+        For i As Integer = 0 To 5
+            gUsers.Columns.Add(New DataGridViewTextBoxColumn)
+        Next
+        gUsers.Rows.Add("", sMail2, 0, 1, 1, 0)
+        Assert.Empty(AnswerDialogs(Sub() SaveExternalEmail(iExport2, gUsers, Cn(), enFormManager.Win)))
+        Assert.Equal(iExport & ":0," & iExport2 & ":1", Scalar("SELECT string_agg(""CRExportCode"" || ':' || ""NotifE_MailCC"", ',' ORDER BY ""CRExportCode"") FROM ""CRUsers"" WHERE ""E_Mail"" = '" & sMail2 & "'"))
     End Sub
 
     <Fact>
@@ -272,6 +282,11 @@ Public Class SchedulerDataTests
         Assert.Equal("WHERE a = 'C''1' AND b = 'C''1' AND c = '01/02/2027'", getReqViaParamsRPT("WHERE a = $[0] AND b = $[Client] AND c = $[1]", ht))
         Dim ex = Assert.Throws(Of Exception)(Sub() getStrViaParamsRPT("$[0]", New Hashtable From {{"Client", "C1"}}))
         Assert.StartsWith("getStrViaParamsRPT : ", ex.Message)
+
+        ' Old aliases of an export, with indexes of one and two digits.
+        Dim oOld As New clsExport("", Cn(), Win) With {.MailSubject = "Relance $1 du $12", .ExportFileName = "relance_$12_$1.pdf"}
+        Assert.True(oOld.CheckAliasExport())
+        Assert.Equal({"Relance $[1] du $[12]", "relance_$[12]_$[1].pdf"}, {oOld.MailSubject, oOld.ExportFileName})
     End Sub
 
     <Fact>

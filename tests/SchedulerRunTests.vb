@@ -174,6 +174,9 @@ Public Class SchedulerRunTests
         oFile.Execute()
         Assert.Equal("E1", Journal())
         Assert.Equal({"E1_C1.pdf"}, Directory.GetFiles(Dir, "E*").Select(Function(f) Path.GetFileName(f)))
+        ' An export built with only its code loads itself before it runs.
+        Call New clsExport(c(3).ToString, AdocnParams, Win).Execute()
+        Assert.Equal("E1,E2", Journal())
     End Sub
 
     <Fact>

@@ -885,9 +885,9 @@ Partial Public Class B1CrystalBox_Tools
                     s2 = r.Cells(4).Value
                     s3 = r.Cells(5).Value
 
-                    ' The DELETE matches on E_Mail alone. Rows for this address under other
-                    ' exports are removed as well before it is re-inserted for pExportCode.
-                    rs.Open("DELETE FROM ""CRUsers"" WHERE ""E_Mail"" = '" & Replace(sEmail, "'", "''") & "'", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+                    ' The DELETE matches this export's row for the address only, so the rows
+                    ' for this address under other exports are kept.
+                    rs.Open("DELETE FROM ""CRUsers"" WHERE ""CRExportCode"" = " & pExportCode.ToString & " AND ""E_Mail"" = '" & Replace(sEmail, "'", "''") & "'", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     rs.Open("INSERT INTO ""CRUsers""(""CRExportCode"", ""E_Mail"", ""NotifSAP"", ""NotifE_Mail"", ""NotifE_MailCC"", ""NotifE_MailCCi"") VALUES(" & pExportCode.ToString & ", '" & Replace(sEmail, "'", "''") & "', 0, " & s1 & " ," & s2 & " ," & s3 & ")", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 Else
                     Try

@@ -181,13 +181,14 @@ Public Class clsExport
                         ' A "$" in the last position is never examined, since there is no
                         ' character after it to test.
                         While intIdx >= 0 AndAlso intIdx < strObjet.Length - 1
-                            ' Only a "$" directly followed by a digit is rewritten, and every
-                            ' occurrence of that exact alias in the string is replaced at
-                            ' once. For example, "$0 à $1" becomes "$[0] à $[1]". Aliases
-                            ' already written as "$[...]" are left alone.
+                            ' Only a "$" directly followed by a digit is rewritten, with all
+                            ' the digits that follow it, and every occurrence of that exact
+                            ' alias in the string is replaced at once. For example, "$0 à $12"
+                            ' becomes "$[0] à $[12]". Aliases already written as "$[...]" are
+                            ' left alone.
                             If strObjet.Chars(intIdx + 1).ToString <> "[" AndAlso IsNumeric(strObjet.Chars(intIdx + 1).ToString) Then
-                                Dim strAlias As String = "$" & strObjet.Chars(intIdx + 1).ToString
-                                strObjet = strObjet.Replace(strAlias, "$[" & strObjet.Chars(intIdx + 1).ToString & "]")
+                                Dim strAlias As String = System.Text.RegularExpressions.Regex.Match(strObjet.Substring(intIdx), "^\$\d+").Value
+                                strObjet = System.Text.RegularExpressions.Regex.Replace(strObjet, "\" & strAlias & "(?!\d)", "$$[" & strAlias.Substring(1) & "]")
                                 bolIfReplacement = True
 
                                 ' The search restarts from 0 because Replace may have changed
@@ -485,7 +486,9 @@ Public Class clsExport
             ScriptAfterError = oFields("AfterScriptOnError").Value.ToString
 
             oFields = Nothing
+            oRs.Close()
         Catch ex As Exception
+            If oRs.State = ADODB.ObjectStateEnum.adStateOpen Then oRs.Close()
             AddLog(strFunctionName, "LoadExport n°" & Code & " : " & ex.Message & ex.StackTrace, clsGeneralSetting.Logger.En_LogDetail.Critical)
             ' Only the message is rethrown, not the original exception, so the stack trace
             ' exists only in the log line above.
@@ -513,7 +516,7 @@ Public Class clsExport
 
         Try
             If Code <> "" Then
-                If Name <> "" Then
+                If Name = "" Then
                     AddLog(strFunctionName, "Chargement de l'export n°" & Code, clsGeneralSetting.Logger.En_LogDetail.Detailled)
                     Load()
                 End If
