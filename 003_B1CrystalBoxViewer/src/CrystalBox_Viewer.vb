@@ -76,10 +76,13 @@ Partial Public Class CrystalBox_Viewer
     End Property
 
     ''' <summary>Dernière erreur enregistrée en cas de retour False du DLL (lsite des erreurs via AfficherErreur)</summary>
-    Public Shared ReadOnly Property LastErrorString() As String
+    Public Shared Property LastErrorString() As String
         Get
             Return _LastErrorString
         End Get
+        Set(ByVal value As String)
+            _LastErrorString = value
+        End Set
     End Property
 
     Public Shared ReadOnly Property ExportedFile() As Object

@@ -72,10 +72,10 @@ Partial Public Class B1CrystalBox_Tools
     Public Shared ReadOnly Property ReportDef As GarreVik.ICrystalDefinition
         Get
             Dim oRD As GarreVik.ICrystalDefinition = ValreRio.Tools.getCrystalTools(AppName)
+            If oRD Is Nothing Then Throw New Exception("Aucun runtime crystal report installé. Contacter votre intégrateur SAP Business One")
             ' Silent mode is on only when running as the service, so no dialog can block an
             ' unattended export.
             oRD.SilentMode = modMaster.RunMode = B1CrystalBox_Viewer.CrystalBox_Viewer.enRunMode.ModeService
-            If oRD Is Nothing Then Throw New Exception("Aucun runtime crystal report installé. Contacter votre intégrateur SAP Business One")
             Return oRD
         End Get
     End Property
@@ -210,6 +210,7 @@ Partial Public Class B1CrystalBox_Tools
                 FileRPTCode = DuplicationFileRPT(FileRPT, cnADO, TaskCode)
                 rs.MoveNext()
             End While
+            rs.Close()
 
             ' Returns the code of the new task.
             Return TaskCode
@@ -399,8 +400,8 @@ Partial Public Class B1CrystalBox_Tools
             Select Case pFormManager
                 Case enFormManager.Win
                     Dim cb As ComboBox = pCb
-                    cb.Items.Add("")
                     cb.Items.Clear()
+                    cb.Items.Add("")
                     For Each sPrinter As String In IXVINOR_ClassLib.Printers.GetPrintersList()
                         cb.Items.Add(sPrinter)
                     Next
@@ -1118,6 +1119,7 @@ Partial Public Class B1CrystalBox_Tools
             sWait.SetMessage("Vérification de la base de paramétrage...")
             If CheckInstall() = False Then
                 sWait.Close()
+                retour.Close()
                 MsgBox("La base de données n'est pas à jour !", MsgBoxStyle.Critical)
                 Return Nothing
             End If

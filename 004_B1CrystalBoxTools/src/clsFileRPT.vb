@@ -69,9 +69,8 @@ Public Class clsParamsRPT
                 Throw New Exception("Le code de l'export est vide !")
             End If
         Catch ex As Exception
-            ' Errors, including an empty export code, are only shown in a message box and not
-            ' rethrown, so the caller cannot tell that the save failed.
-            MsgBox("SaveParamsRPT : " & ex.Message)
+            ' Errors, including an empty export code, are passed on to the caller.
+            Throw New Exception("SaveParamsRPT : " & ex.Message)
         End Try
     End Sub
     Public Sub Load()
@@ -91,6 +90,7 @@ Public Class clsParamsRPT
             End While
             oRs.Close()
         Catch ex As Exception
+            If oRs.State = ObjectStateEnum.adStateOpen Then oRs.Close()
             Throw New Exception("LoadParamsRPT : " & ex.Message)
         End Try
     End Sub
@@ -167,7 +167,7 @@ Public Class clsReceivers
                 Throw New Exception("Le code de l'export est vide !")
             End If
         Catch ex As Exception
-            MsgBox("SaveParamsRPT : " & ex.Message)
+            Throw New Exception("SaveParamsRPT : " & ex.Message)
         End Try
     End Sub
     Public Sub Load()
@@ -195,6 +195,7 @@ Public Class clsReceivers
             End While
             oRs.Close()
         Catch ex As Exception
+            If oRs.State = ObjectStateEnum.adStateOpen Then oRs.Close()
             Throw New Exception("LoadReceivers : " & ex.Message)
         End Try
     End Sub
@@ -248,7 +249,7 @@ Public Class clsAttachments
                 Throw New Exception("Le code de l'export est vide !")
             End If
         Catch ex As Exception
-            MsgBox("SaveAttachments : " & ex.Message)
+            Throw New Exception("SaveAttachments : " & ex.Message)
         End Try
     End Sub
 End Class

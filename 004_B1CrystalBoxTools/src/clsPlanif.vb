@@ -365,11 +365,13 @@ Public Class clsPlanif
             Rs = Nothing
         Catch ex As Exception
             AddLog(Methode, "Erreur de l'execution de la planificiation n°" & Me.Code & " : " & ex.Message & ex.StackTrace, En_LogDetail.Erreur)
-            ' Clears the running flag on failure so the schedule is not left marked as running.
-            ' The Recordset is reused here before being released.
-            Dim Sql As String = "UPDATE ""Planifications"" SET ""DateRunningExecution"" = NULL WHERE ""Code"" = " & SqlNumber(Me.Code)
-            AddLogForQuery(Methode, Sql, "IXVINOR_CrystalParams")
-            Rs.Open(Sql, Me.cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+            ' Clears the running flag on failure so the schedule is not left marked as running
+            ' (an unsaved schedule has none). The Recordset is reused here before being released.
+            If Me.Code <> "" Then
+                Dim Sql As String = "UPDATE ""Planifications"" SET ""DateRunningExecution"" = NULL WHERE ""Code"" = " & SqlNumber(Me.Code)
+                AddLogForQuery(Methode, Sql, "IXVINOR_CrystalParams")
+                Rs.Open(Sql, Me.cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+            End If
             If Runtime.InteropServices.Marshal.IsComObject(Rs) Then Runtime.InteropServices.Marshal.ReleaseComObject(Rs)
             Rs = Nothing
             Throw New Exception("ExecutePlanification : " & ex.Message)

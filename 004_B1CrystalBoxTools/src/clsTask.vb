@@ -50,6 +50,7 @@ Public Class clsTask
                     Rs.Close()
                     Return id
                 Else
+                    Rs.Close()
                     Throw New Exception("INSERT : La tâche avec le nom '" & Name & "' existe déjà dans la base de données!")
                 End If
             Else

@@ -98,14 +98,14 @@ Public Class modMaster
                       Optional ByRef pCnxParams As ADODB.Connection = Nothing) _
                       As CrystalBox_Viewer.enExportStatut
         CrystalBox_Viewer.Init(RunMode, False)
+        Dim Rs As New ADODB.Recordset
         Try
-            Dim Rs As New ADODB.Recordset
             ' SMTP settings come from the row with Code 1 and are loaded before every export, even
-            ' one without mailing. A missing row or any read error returns the error status
-            ' without trying the export.
+            ' one without mailing. A missing row or any read error returns the error status, with
+            ' its reason in LastErrorString, without trying the export.
             Rs.Open("SELECT * FROM ""ParamsSMTP"" WHERE ""Code"" = 1", B1CrystalBox_Tools.AdocnParams, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If Rs.EOF Then
-                Return CrystalBox_Viewer.enExportStatut.FAILED
+                Throw New Exception("Les paramètres SMTP ne sont pas renseignés !")
             Else
                 CrystalBox_Viewer.Params.Mail_Expediteur = Rs.Fields("Sender").Value.ToString
                 CrystalBox_Viewer.Params.Mail_UseSSL = CType(Rs.Fields("UseSSL").Value, Boolean)
@@ -117,6 +117,8 @@ Public Class modMaster
                 Rs.Close()
             End If
         Catch ex As Exception
+            If Rs.State = ADODB.ObjectStateEnum.adStateOpen Then Rs.Close()
+            CrystalBox_Viewer.LastErrorString = "DoExport : " & ex.Message
             Return CrystalBox_Viewer.enExportStatut.FAILED
         End Try
         Return CrystalBox_Viewer.DoExport(pCommand, pCloseAppOnEnd, pReport)
