@@ -145,6 +145,19 @@ Public Class XMLHelperTests
     End Sub
 
     <Fact>
+    Public Sub AfterADeleteTheRowNowAtTheCurrentLineIsReadAndWritten()
+        Dim d As New clsDocument(Orders), L As clsDocumentLines = d.Lines
+        For i As Integer = 0 To 2
+            If i > 0 Then L.Add()
+            L.SetProp("ItemCode", "ABC".Substring(i, 1))
+        Next
+        L.SetCurrentLine(1)
+        L.Delete()
+        L.SetProp("Quantity", "4")
+        Assert.Equal("1|C|4", L.CurrentLine & "|" & L.GetProp("ItemCode") & "|" & d.XMLDoc.SelectSingleNode("//Document_Lines/row[2]/Quantity")?.InnerText)
+    End Sub
+
+    <Fact>
     Public Sub TwoPassSaveDropsOnlyEmptyValuesFromItsFirstPass()
         Dim d As clsDocument = NewOrder(), r As New clsDocument(Orders)
         d.SetProp("DocDueDate", "")

@@ -622,8 +622,10 @@ Public Class XMLHelper
         Public Overridable Sub Delete()
             _Rows.RemoveChild(_Row)
             ' The index is clamped to the new last row: deleting index 2 of 3 rows leaves
-            ' CurrentLine at 1. Deleting the only row gives -1.
-            CurrentLine = Min(_CurrentLine, Me.Count - 1)
+            ' CurrentLine at 1. Deleting the only row gives -1. The row at that index becomes the
+            ' current row (this class's own SetCurrentLine, so a paired collection moves only when
+            ' its own Delete runs).
+            MyClass.SetCurrentLine(Min(_CurrentLine, Me.Count - 1))
         End Sub
 
         Public Overridable Function Count() As Integer
