@@ -123,6 +123,13 @@ Public Class EcotaxeTests
                           CType(f.Controls("btnOK"), Button).PerformClick()
                       End Sub)
         Assert.Equal(clsEcotaxe.en_EcotaxeManagement.DEEE_SORECOP_UDT, eChoice)
+
+        ' Another company, with neither: its own mode is reported, not the connected one's.
+        Process.Start(New ProcessStartInfo("bash", "stubs/pg.sh company " & Schema & "_2") With {.UseShellExecute = False, .WorkingDirectory = sRoot}).WaitForExit()
+        Dim oOther As New SAPbobsCOM.Company With {.Server = SBOTools.SBOcomp.Server, .CompanyDB = Schema & "_2", .DbUserName = "b1", .DbPassword = "b1"}
+        Assert.Equal(0, oOther.Connect())
+        Assert.Equal(clsEcotaxe.en_EcotaxeManagement.None, clsEcotaxe.GetEcotaxeManagementInCompany(oOther))
+        oOther.Disconnect()
     End Sub
 
     <Fact>

@@ -155,6 +155,7 @@ Public Class clsEcotaxe
                 Else
                     lxmlDoc.InnerXml = My.Resources.resEcotaxes.XML_UDO_v9_0
                 End If
+                If Marshal.IsComObject(lOPT1_EcotaxeUDO) Then Call Runtime.InteropServices.Marshal.ReleaseComObject(lOPT1_EcotaxeUDO)
                 lOPT1_EcotaxeUDO = SBOTools.SBOcomp.GetBusinessObjectFromXML(lxmlDoc.InnerXml, 0)
 
                 If lOPT1_EcotaxeUDO.Add <> 0 Then Throw New Exception("Impossible de créer l'UDO OPT1_ECOTAXE : " & SBOTools.SBOcomp.GetLastErrorDescription)
@@ -880,7 +881,7 @@ Public Class clsEcotaxe
 
         Call SBOTools.AddLog("Vérification du système d'Ecotaxe Opti-One embarqué dans la base", 6)
 
-        lComp_UdoOPT1_ECOTAXE = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserObjectsMD)
+        lComp_UdoOPT1_ECOTAXE = pComp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserObjectsMD)
 
         Call SBOTools.AddLog("Vérification par présence de l'UDO ""OPT1_ECOTAXE""", 6)
         ' The UDO is checked first, so a company holding both the UDO and the DEEE table is
@@ -889,7 +890,7 @@ Public Class clsEcotaxe
             Call SBOTools.AddLog("L'UDO ""OPT1_ECOTAXE"" n'existe pas => vérification par présence de l'UDT ""OPT1_DEEE""", 6)
 
             If Marshal.IsComObject(lComp_UdoOPT1_ECOTAXE) Then Call Runtime.InteropServices.Marshal.ReleaseComObject(lComp_UdoOPT1_ECOTAXE)
-            If SBOTools.UDTExists("OPT1_DEEE") Then
+            If CType(pComp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables), SAPbobsCOM.UserTablesMD).GetByKey("OPT1_DEEE") Then
                 ' Si l'UDT OPT1_DEEE existe => Passage en gestion via DEEE/SORECOP
                 Call SBOTools.AddLog("L'UDT ""OPT1_DEEE"" existe => mode de gestion = " & clsEcotaxe.en_EcotaxeManagement.DEEE_SORECOP_UDT.ToString, 6)
                 Return clsEcotaxe.en_EcotaxeManagement.DEEE_SORECOP_UDT
