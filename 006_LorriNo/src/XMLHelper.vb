@@ -66,6 +66,8 @@ Public Class XMLHelper
             TaxExtension = New clsTaxExtension(Me)
             If XMLDoc.SelectSingleNode("/BOM/BO/BatchNumbers") Is Nothing Then XMLDoc.SelectSingleNode("/BOM/BO").AppendChild(XMLDoc.CreateNode(Xml.XmlNodeType.Element, "BatchNumbers", ""))
             Lines_BatchNumbers = New clsGlobalBatchNumbers(Me)
+            ' Lines is built before the batch wrapper, so it is handed the new one here.
+            Lines.GlobalBatchNumbers = Lines_BatchNumbers
         End Sub
 
         ''' <summary>
@@ -115,7 +117,7 @@ Public Class XMLHelper
                                 pVal = Date2Str(CType(pVal, Date))
                             End If
                         End If
-                    ElseIf pTranslateEnum AndAlso IDoc.GetProperty(pProperty).PropertyType.Name.EndsWith("Enum") Then
+                    ElseIf pTranslateEnum AndAlso Not pProperty.StartsWith("U_") AndAlso IDoc.GetProperty(pProperty).PropertyType.Name.EndsWith("Enum") Then
                         'on reconvertie la valeur de la EnumValue en valeur de la table, pour pouvoir traiter le champ dans l'import via SBObob
                         Dim MyEnumGetType As Type = Type.GetType("SAPbobsCOM." & IDoc.GetProperty(pProperty).PropertyType.Name & ",Interop.SAPbobsCOM", False, True)
                         ' The value is taken as a database value first and stored as the enum
@@ -262,6 +264,7 @@ Public Class XMLHelper
                 ' Reached only after a successful save, so this exception means the document
                 ' exists in the database with uncorrected values.
                 If Doc.Update <> 0 Then
+                    If System.Runtime.InteropServices.Marshal.IsComObject(Doc) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(Doc)
                     Throw New Exception("Document enregistré, mais adresses ou quantités incorrectes et la correction automatique a échouée !" & vbCrLf & _
                                         "Veuillez corriger manuellement l'adresse dans SAP Business One." & vbCrLf & vbCrLf &
                                         "Détail=" & SBOcomp.GetLastErrorDescription)
@@ -314,7 +317,8 @@ Public Class XMLHelper
         End Property
 
         Public Function GetByKey(ByVal pDocEntry As Integer) As Boolean
-            ' oDoc is kept for Cancel and released in Dispose; a second call replaces it.
+            ' oDoc is kept for Cancel and released in Dispose; a second call releases and replaces it.
+            If oDoc IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(oDoc) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oDoc)
             oDoc = SBOcomp.GetBusinessObject(DocType)
             GetByKey = oDoc.GetByKey(pDocEntry)
             If GetByKey Then
@@ -329,6 +333,7 @@ Public Class XMLHelper
                 _DocEntry = pDocEntry
                 Me.InitObjetsFromXML()
             Else
+                If System.Runtime.InteropServices.Marshal.IsComObject(oDoc) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oDoc)
                 oDoc = Nothing
             End If
         End Function
@@ -361,6 +366,7 @@ Public Class XMLHelper
                 SBOcomp.XMLAsString = True
                 ' The fallback builds the object from the uncleaned XMLDoc, so the stripping from
                 ' the first attempt does not apply here.
+                If System.Runtime.InteropServices.Marshal.IsComObject(NewDoc) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(NewDoc)
                 NewDoc = SBOcomp.GetBusinessObjectFromXML(StrCleanInnerXMLForDIAPI(XMLDoc.InnerXml), 0)
                 Err = (NewDoc.Add <> 0)
             End If
@@ -375,6 +381,7 @@ Public Class XMLHelper
             End If
             ' Err is a Boolean converted to Integer: False gives 0 and True gives -1. Callers
             ' therefore get 0 on success and -1 on failure, never the DI error code.
+            If System.Runtime.InteropServices.Marshal.IsComObject(NewDoc) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(NewDoc)
             Return Err
         End Function
 
@@ -435,6 +442,7 @@ Public Class XMLHelper
                 If SBOcomp.GetLastErrorDescription = "" OrElse SBOcomp.GetLastErrorDescription.Contains("Erreur interne") Then
                     'l'erreur n'a pas été retourné, on va refaire une tentative avec Browser.ReadXML+Update
                     AddLog(My.Application.Info.ProductName & " : XMLHelper.clsDocument.Update : Echec d'enregistrement avec NewDoc.UpdateFromXML sans message d'erreur en retour. -> Tentative avec NewDoc.Browser.ReadXML+Update", AddLogLevel.Warning)
+                    If System.Runtime.InteropServices.Marshal.IsComObject(NewDoc) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(NewDoc)
                     NewDoc = SBOcomp.GetBusinessObject(DocType)
                     SBOcomp.XMLAsString = True
                     NewDoc.Browser.ReadXml(StrCleanInnerXMLForDIAPI(DocXML.InnerXml))
@@ -445,6 +453,7 @@ Public Class XMLHelper
                 'Arrêt direct si échec ET avant la correction du bug avec AddressExtension car un échec probable
                 '  empêcherait de détecter la raison exacte de l'erreur dans l'analyse du Retour
                 AddLog(My.Application.Info.ProductName & " : XMLHelper.clsDocument.Update failed : " & SBOcomp.GetLastErrorDescription, AddLogLevel.Error)
+                If System.Runtime.InteropServices.Marshal.IsComObject(NewDoc) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(NewDoc)
                 Exit Function
             ElseIf SaveMode = enXmlSaveMode.En2_Passe_CorrectionBugSAP_NULL_VIDE Then
                 '29/04/2015 : En deux fois à cause de bug DIAPI lors d'un ADD
@@ -453,6 +462,7 @@ Public Class XMLHelper
                     If SBOcomp.GetLastErrorDescription = "" OrElse SBOcomp.GetLastErrorDescription.Contains("Erreur interne") Then
                         'l'erreur n'a pas été retourné, on va refaire une tentative avec Browser.ReadXML+Update
                         AddLog(My.Application.Info.ProductName & " : XMLHelper.clsDocument.Update : Echec d'enregistrement avec NewDoc.UpdateFromXML sans message d'erreur en retour. -> Tentative avec NewDoc.Browser.ReadXML+Update", AddLogLevel.Warning)
+                        If System.Runtime.InteropServices.Marshal.IsComObject(NewDoc) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(NewDoc)
                         NewDoc = SBOcomp.GetBusinessObject(DocType)
                         SBOcomp.XMLAsString = True
                         NewDoc.Browser.ReadXml(StrCleanInnerXMLForDIAPI(XMLDoc.InnerXml))
@@ -463,11 +473,13 @@ Public Class XMLHelper
                     'Arrêt direct si échec ET avant la correction du bug avec AddressExtension car un échec probable
                     '  empêcherait de détecter la raison exacte de l'erreur dans l'analyse du Retour
                     AddLog(My.Application.Info.ProductName & " : XMLHelper.clsDocument.Update failed : " & SBOcomp.GetLastErrorDescription, AddLogLevel.Error)
+                    If System.Runtime.InteropServices.Marshal.IsComObject(NewDoc) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(NewDoc)
                     Exit Function
                 End If
             End If
 
             ' VerifUpdate can still throw after a successful save.
+            If System.Runtime.InteropServices.Marshal.IsComObject(NewDoc) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(NewDoc)
             If Update = 0 Then VerifUpdate()
         End Function
 
@@ -551,7 +563,7 @@ Public Class XMLHelper
                                 pVal = Date2Str(CType(pVal, Date))
                             End If
                         End If
-                    ElseIf pTranslateEnum AndAlso _Type.GetProperty(pProperty).PropertyType.Name.EndsWith("Enum") Then
+                    ElseIf pTranslateEnum AndAlso Not pProperty.StartsWith("U_") AndAlso _Type.GetProperty(pProperty).PropertyType.Name.EndsWith("Enum") Then
                         'on reconvertie la valeur de la EnumValue en valeur de la table, pour pouvoir traiter le champ dans l'import via SBObob
                         Dim MyEnumGetType As Type = Type.GetType("SAPbobsCOM." & _Type.GetProperty(pProperty).PropertyType.Name & ",Interop.SAPbobsCOM", False, True)
                         Try
@@ -700,8 +712,9 @@ Public Class XMLHelper
 
         Public Overridable Sub MoveCurrentLineToIndex(ByVal pIndex As Integer)
             ' Indexes count all child nodes of the container. Moving the row at 2 to 0 turns A,B,C
-            ' into C,A,B.
-            _Rows.InsertBefore(_Rows.ChildNodes.Item(_CurrentLine), _Rows.ChildNodes.Item(pIndex))
+            ' into C,A,B; moving the row at 0 to 2 turns it into B,C,A.
+            ' Moving down, the row goes before the one after the target, since it leaves its own place.
+            _Rows.InsertBefore(_Rows.ChildNodes.Item(_CurrentLine), _Rows.ChildNodes.Item(If(pIndex > _CurrentLine, pIndex + 1, pIndex)))
             CurrentLine = pIndex
         End Sub
 

@@ -406,8 +406,9 @@ Public Class clsEcotaxe
 
                     ' The second Replace points the archived copy at the archived fnGetExpnsCode.
                     ' This block must therefore run after the previous one, which is the only
-                    ' place lFN1ParamNameNew is set.
-                    pADOComp.Execute(lFNDefinition.Replace(lFNName, lFNName & "_" & Format(Now, "yyyyMMdd")).Replace(lFN1ParamName, lFN1ParamNameNew))
+                    ' place lFN1ParamNameNew is set; when that one was not archived in this run,
+                    ' the copy keeps calling fnGetExpnsCode.
+                    pADOComp.Execute(lFNDefinition.Replace(lFNName, lFNName & "_" & Format(Now, "yyyyMMdd")).Replace(lFN1ParamName, If(lFN1ParamNameNew = "", lFN1ParamName, lFN1ParamNameNew)))
                     ADOTools.DropFunction(pADOComp, , lFNName, ADOTools.en_DataServerTypes.RelSQL)
                     pADOComp.Execute(IIf(SBOTools.IsB1HVersion, My.Resources.resEcotaxes.SQL_fnGetUnitPrice_HANA, My.Resources.resEcotaxes.SQL_fnGetUnitPrice_MSSQL))
                 End If
