@@ -186,9 +186,9 @@ Public Class ProgramTests
     End Sub
 
     ' The program started from a command line (same settings); its exit code.
-    Private Shared Function RunProgram(pArgs As String, Optional pCloseWindow As String = Nothing) As Integer
+    Private Shared Function RunProgram(pArgs As String, ParamArray pCloseWindows() As String) As Integer
         Using pr As Process = Process.Start(New ProcessStartInfo("mono", """" & GetType(frmPlanif).Assembly.Location & """ " & pArgs) With {.UseShellExecute = False})
-            If pCloseWindow IsNot Nothing Then Assert.True(CloseXWindow(pCloseWindow))
+            For Each w As String In pCloseWindows : Assert.True(CloseXWindow(w)) : Next
             If Not pr.WaitForExit(60000) Then pr.Kill()
             Return If(pr.HasExited, pr.ExitCode, -1)
         End Using
@@ -209,6 +209,18 @@ Public Class ProgramTests
         Assert.Equal(2, Directory.GetFiles(Path.Combine(Dir, "spool", "Bureau")).Length)
         ' Only a report: its preview shows, and closing it ends the program.
         Assert.Equal(0, RunProgram(sRpt, "Aper"))
+    End Sub
+
+    <Fact>
+    Public Sub WithoutTheParameterBaseTheSchedulerAndTheMenuCloseAtOnce()
+        ' The scheduler, opened while the connection already made is still at hand: nothing more runs.
+        Assert.NotNull(AdocnParams)
+        GlobalSaveSetting(App, "Planification", "SQLServer", "127.0.0.1:1")
+        Dim f As New frmPlanif
+        Assert.Equal({"Veuillez vérifier votre licence B1-CrystalBox", "La base de paramétrage pour le planificateur de Crystal Report n'est pas créée." & vbCrLf & "Voulez-vous la créer ?", "La base de données ne s'est pas créée !"}, AnswerDialogs(Sub() f.Show()))
+        Assert.Equal(0L, CLng(Sql("SELECT COUNT(*) FROM ""ParamsSMTP""")))
+        ' The program with a command: the same two answers, then it ends without running the command.
+        Assert.Equal(0, RunProgram("""" & Rpt.Replace("/", "") & """ /setparm:Super=N /exportto:""" & Path.Combine(Dir, "out", "cmd.pdf").Replace("/", "") & """", "Installation", "B1CrystalBoxTools"))
     End Sub
 
     ' Closes another process's window (title starting with pTitle) as a window manager does.
@@ -302,6 +314,32 @@ Public Class ProgramTests
                 CType(w.AcceptButton, Button).PerformClick()
             End Sub))
         Assert.Equal({"PROGTESTS", "AUTRE"}, CType(P(f, "cbDatabase"), ComboBox).Items.Cast(Of String))
+        CloseScheduler(f)
+    End Sub
+
+    <Fact>
+    Public Sub SchedulerTreeStaysUsableAfterAFailedRebuildSelectionOrConnection()
+        Dim iA As Integer = New clsTask("", AdocnParams, enExecMode.Win) With {.Name = "A"}.Save()
+        Dim iB As Integer = New clsTask("", AdocnParams, enExecMode.Win) With {.Name = "B"}.Save()
+        Dim iC As Integer = New clsTask("", AdocnParams, enExecMode.Win) With {.Name = "C"}.Save()
+        Sql("INSERT INTO ""Planifications""(""TaskCode"", ""ExecMode"", ""Value1"", ""EachMode"", ""Value2"", ""Hour2"") VALUES(" & iB & ", 2, -1, 0, '31/02/2030', '07:45')")
+        Sql("UPDATE ""Cnx"" SET ""GeneralSettings"" = '<GeneralSettings><DB name=""ABSENTE"" Server=""127.0.0.1:1"" ServerType=""dst_HANADB"" CompanyDB=""absente"" DBLogin=""b1"" DBPassword=""" & StrCrypt("b1", K) & """ B1User=""manager"" B1Password=""" & StrCrypt("manager", K) & """ /></GeneralSettings>' WHERE ""Code"" = 1")
+        Dim f As New frmPlanif, tv As TreeView = P(f, "tvTache")
+        ' A schedule with a date that is no date: the rebuild fails, the tree still shows.
+        Assert.Contains(AnswerDialogs(Sub() f.Show()), Function(m) m.StartsWith("LoadParams : "))
+        Assert.True(tv.Visible)
+        Assert.False(CType(P(f, "tvTacheWait"), TreeView).Visible)
+        Sql("DELETE FROM ""Planifications""")
+        Assert.Empty(Sel(tv, "T" & iA))
+        ' A task deleted meanwhile (by another user): its node is gone after the rebuild.
+        Sql("DELETE FROM ""Tasks"" WHERE ""Code"" = " & iC)
+        Assert.StartsWith("tvTache_AfterSelect : ", Sel(tv, "T" & iC).Single)
+        Sel(tv, "T" & iB)
+        Assert.Equal("B", P(f, "tbTasksName").Text)
+        ' A company that can't be reached: the error shows, the tree can still be left.
+        Assert.StartsWith("cbDatabase_SelectedIndexChanged : ", AnswerDialogs(Sub() P(f, "cbDatabase").SelectedItem = "ABSENTE").Single)
+        Assert.Empty(Sel(tv, "T" & iA))
+        Assert.Equal("T" & iA, tv.SelectedNode.Name)
         CloseScheduler(f)
     End Sub
 

@@ -134,6 +134,7 @@ Public Class frmMenuPrincipal
         adocnB1CBParams = B1_CrystalBox_Tools.B1CrystalBox_Tools.ConnectDBParams()
         If adocnB1CBParams Is Nothing Then 'Problème, quitter l’appli.
             Me.Close()
+            Exit Sub
         End If
 
         'Init de la "dll master" (B1-CrystalBox_Tools)

@@ -36,6 +36,7 @@ Partial Public Class frmPlanif
         Dim cnn As ADODB.Connection = ConnectDBParams()
         If cnn Is Nothing Then
             Me.Close()
+            Exit Sub
         End If
         'vérifier les alias
         If CheckAliasExports() Then

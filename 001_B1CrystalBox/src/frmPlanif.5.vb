@@ -444,8 +444,10 @@ Partial Public Class frmPlanif
             End If
             loadExport = False
 
+            rs.Close()
             rs = Nothing
         Catch ex As Exception
+            loadExport = False
             MsgBox("cbDatabase_SelectedIndexChanged : " & ex.Message & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical)
         End Try
     End Sub
