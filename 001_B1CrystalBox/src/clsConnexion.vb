@@ -9,6 +9,7 @@ Public Class clsConnexions
 	''' </summary>
 	Public Function Add(ByVal pKey As String, ByVal pCnxString As String) As Boolean
 		Try
+			If hCnxs.Contains(pKey) Then Return False
 			hCnxs.Add(pKey, New clsConnexion(pCnxString))
 			Return True
 		Catch ex As Exception
@@ -50,6 +51,7 @@ Public Class clsConnexion
 	End Function
 	Public Function Connect(ByVal pCnxString As String) As Boolean
 		Try
+			cnx.Close()
 			cnx = New System.Data.Odbc.OdbcConnection(pCnxString)
 			Return Me.Connect
 		Catch ex As Exception

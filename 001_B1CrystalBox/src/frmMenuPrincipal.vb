@@ -32,6 +32,7 @@ Public Class frmMenuPrincipal
         Catch ex As Exception
             MsgBox("La sauvegarde n'a pas pu se faire dans la base de données IXVINOR_CrystalParams car elle n'existe pas !" & vbCrLf & _
             "Veuillez ouvrir l'outil de planification afin de créer la base de données.", MsgBoxStyle.Information)
+            Exit Sub
         End Try
 
         'Sauvegarde des paramétres SMTP
@@ -85,7 +86,7 @@ Public Class frmMenuPrincipal
             If OpenFileDialog1.FileName <> "" Then
                 ' These are saved only after OK with a file name, so Cancel keeps the previous
                 ' values.
-                GlobalSaveSetting("B1-CrystalBox", "Last", "InitialDirectory", OpenFileDialog1.InitialDirectory, Nothing)
+                GlobalSaveSetting("B1-CrystalBox", "Last", "InitialDirectory", IO.Path.GetDirectoryName(OpenFileDialog1.FileName), Nothing)
                 GlobalSaveSetting("B1-CrystalBox", "Last", "FileName", OpenFileDialog1.FileName, Nothing)
 
                 'Ouverture d'un nouveau CRV singleton

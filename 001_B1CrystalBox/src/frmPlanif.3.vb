@@ -59,6 +59,7 @@ Partial Public Class frmPlanif
             Next
             lCmd.Execute()
         Catch ex As Exception
+            If lRecParamsSMTP.State = 1 Then lRecParamsSMTP.Close()
             MsgBox("SaveParamsSMTPRegToBDD : " + ex.Message)
         End Try
 
@@ -141,10 +142,11 @@ Partial Public Class frmPlanif
         'Enregistrement des utilisateurs SAP
         Try
             Dim dt As New ADODB.Recordset
-            ' Errors while saving SAP users are ignored. The confirmation below is shown even if
-            ' either save failed.
+            ' A failed save of the SAP users is shown and ends here, without the confirmation below.
             SaveExternalEmail(0, dgvUsersSAP, AdocnParams, enFormManager.Win)
-        Catch
+        Catch ex As Exception
+            MsgBox("saveEtatDestinataireEmail : " + ex.Message + vbCrLf + ex.StackTrace)
+            Exit Sub
         End Try
 
         MsgBox("Enregistrement effectuer")

@@ -302,7 +302,7 @@ Partial Public Class frmPlanif
   Private Sub bNewTache_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bNewTache.Click
     Try
       ' The flag is raised before bEnr_Click runs and cleared on both paths. An exception here is
-      ' swallowed with no message.
+      ' shown.
       jetonEnCours = True
       ' The button caption is set to add mode before bEnr_Click is called.
       Me.bEnr.Text = "<-- Ajouter"
@@ -325,6 +325,7 @@ Partial Public Class frmPlanif
       jetonEnCours = False
     Catch ex As Exception
       jetonEnCours = False
+      MsgBox("bNewTache_Click : " & ex.Message & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical)
     End Try
   End Sub
 

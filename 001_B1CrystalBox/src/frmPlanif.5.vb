@@ -117,6 +117,7 @@ Partial Public Class frmPlanif
                     cbSeq.Checked = False
                     dgvSeq.Rows.Clear()
                 End If
+                rs.Close()
                 rs = Nothing
             Else
                 mtbValue1.Enabled = True

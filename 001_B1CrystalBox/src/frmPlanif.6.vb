@@ -378,8 +378,10 @@ suiteU:
                     If Runtime.InteropServices.Marshal.IsComObject(oRs) Then Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
                 Catch ex As Exception
                     If Runtime.InteropServices.Marshal.IsComObject(oRs) Then Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
+                    Throw ex
                 End Try
             Catch ex As Exception
+                Throw ex
             End Try
 
         Catch ex As Exception
