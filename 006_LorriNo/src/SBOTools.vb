@@ -231,9 +231,9 @@ Public Module SBOTools
         Return oRS.Fields.Item(0).Value
     End Function
 
-    ''' <summary>Does the user table pTableName (without "@") exist.</summary>
-    Public Function UDTExists(ByVal pTableName As String) As Boolean
-        Dim oUT As SAPbobsCOM.UserTablesMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables)
+    ''' <summary>Does the user table pTableName (without "@") exist in pComp (the connected company by default).</summary>
+    Public Function UDTExists(ByVal pTableName As String, Optional ByVal pComp As SAPbobsCOM.Company = Nothing) As Boolean
+        Dim oUT As SAPbobsCOM.UserTablesMD = If(pComp, SBOcomp).GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables)
         Return oUT.GetByKey(pTableName)
     End Function
 

@@ -891,7 +891,7 @@ Public Class clsEcotaxe
             Call SBOTools.AddLog("L'UDO ""OPT1_ECOTAXE"" n'existe pas => vérification par présence de l'UDT ""OPT1_DEEE""", 6)
 
             If Marshal.IsComObject(lComp_UdoOPT1_ECOTAXE) Then Call Runtime.InteropServices.Marshal.ReleaseComObject(lComp_UdoOPT1_ECOTAXE)
-            If CType(pComp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables), SAPbobsCOM.UserTablesMD).GetByKey("OPT1_DEEE") Then
+            If SBOTools.UDTExists("OPT1_DEEE", pComp) Then
                 ' Si l'UDT OPT1_DEEE existe => Passage en gestion via DEEE/SORECOP
                 Call SBOTools.AddLog("L'UDT ""OPT1_DEEE"" existe => mode de gestion = " & clsEcotaxe.en_EcotaxeManagement.DEEE_SORECOP_UDT.ToString, 6)
                 Return clsEcotaxe.en_EcotaxeManagement.DEEE_SORECOP_UDT
