@@ -139,6 +139,17 @@ Public Class ViewerTests
             Assert.False(ended.WaitOne(0))
             f.Invoke(Sub() f.Close())
             Assert.True(ended.WaitOne(10000))
+            ' A report with no logon can't run: the error is shown and the preview still ends.
+            ended.Reset()
+            CrystalBox_Viewer.Params.SQL_REPLACECON = False
+            Assert.Equal({"DoPreview : Aucune connexion définie pour le rapport"}, AnswerDialogs(Sub()
+                                                                                                    CrystalBox_Viewer.DoPreview("", Rpt & " /setparm:Client=C1")
+                                                                                                    For i As Integer = 1 To 200
+                                                                                                        If ended.WaitOne(50) Then Exit For
+                                                                                                        Application.DoEvents()
+                                                                                                    Next
+                                                                                                End Sub))
+            Assert.True(ended.WaitOne(0))
         Finally
             RemoveHandler CrystalBox_Viewer.Preview_Ended, h
         End Try

@@ -276,10 +276,15 @@ Partial Public Class CrystalBox_Viewer
         Public report
         ''' <summary>
         ''' Preview_Ended is raised on this preview thread after the report is disposed, so handlers
-        ''' run off the caller's thread.
+        ''' run off the caller's thread. A report that can't be shown is told in a message box, since
+        ''' no caller waits for this thread.
         ''' </summary>
         Sub ShowInThread()
-            report.Preview()
+            Try
+                report.Preview()
+            Catch ex As Exception
+                MsgBox("DoPreview : " & ex.Message, MsgBoxStyle.Critical)
+            End Try
             report.Dispose()
             RaiseEvent_Preview_Ended()
         End Sub
