@@ -67,8 +67,7 @@ Partial Public Class frmPlanif
                 Dim tabAutoPL As New DataTable
                 ' Node names are a letter prefix plus a numeric code, so "E12" gives "12"; the
                 ' CInt calls below then let only integers reach the concatenated SQL.
-                Dim strCodeFichier As String = tvTache.SelectedNode.Name.Replace("E", "")
-                Dim strCodeTache As String = ""
+                Dim strCodeExport As String = tvTache.SelectedNode.Name.Replace("E", "")
 
                 Dim strCmdParam As String = ""
                 Dim strCmdEmails As String = ""
@@ -76,7 +75,7 @@ Partial Public Class frmPlanif
                 Try
                     Dim chrono As New IXVINOR_ClassLib.clsChrono(True, True)
                     'Récupération des paramètres d'Export
-                    strSQL = "SELECT f.""TaskCode"", e.* FROM ""CRFiles"" f INNER JOIN ""CRExports"" e ON e.""CRFileCode"" = f.""Code"" AND f.""Code"" = " & CInt(tvTache.SelectedNode.Parent.Name.Replace("F", "")) & " AND e.""Code"" = " & CInt(strCodeFichier) & " AND f.""TaskCode"" = " & CInt(tvTache.SelectedNode.Parent.Parent.Name.Replace("T", ""))
+                    strSQL = "SELECT f.""TaskCode"", e.* FROM ""CRFiles"" f INNER JOIN ""CRExports"" e ON e.""CRFileCode"" = f.""Code"" AND f.""Code"" = " & CInt(tvTache.SelectedNode.Parent.Name.Replace("F", "")) & " AND e.""Code"" = " & CInt(strCodeExport) & " AND f.""TaskCode"" = " & CInt(tvTache.SelectedNode.Parent.Parent.Name.Replace("T", ""))
                     ' The node's parent supplies the file code and its grandparent the task code,
                     ' so a level 2 node must sit under a file under a task.
                     tabAutoPL = QueryToDataTable(strSQL, AdocnParams, "ExportFile")
@@ -94,7 +93,6 @@ Partial Public Class frmPlanif
                         cbIfRow.Checked = True
                     End If
 
-                    Dim tmpDB As String = cbDatabase.Text
                     cbDatabase.Text = rsAuto.Item("DB")
                     ' CnxType is stored from 1 while combo items count from 0, so a stored 1
                     ' selects Items(0).
@@ -114,16 +112,16 @@ Partial Public Class frmPlanif
                     ' Any FileType outside 1 to 5 leaves the previously checked format button
                     ' selected.
                     Select Case rsAuto.Item("FileType")
-                        Case 1 'PDF
-                            rbPDF.Checked = 1
-                        Case 2 'Word
-                            rbWord.Checked = 1
-                        Case 3 'XLS
-                            rbExcel.Checked = 1
-                        Case 4 'RTF
-                            rbRTF.Checked = 1
-                        Case 5 'HTML
-                            rbHTML.Checked = 1
+                        Case B1_CrystalBox_Tools.clsExport.enExportFormat.PDF
+                            rbPDF.Checked = True
+                        Case B1_CrystalBox_Tools.clsExport.enExportFormat.Word
+                            rbWord.Checked = True
+                        Case B1_CrystalBox_Tools.clsExport.enExportFormat.Excel
+                            rbExcel.Checked = True
+                        Case B1_CrystalBox_Tools.clsExport.enExportFormat.RTF
+                            rbRTF.Checked = True
+                        Case B1_CrystalBox_Tools.clsExport.enExportFormat.HTML
+                            rbHTML.Checked = True
                     End Select
 
                     tbFicPath.Text = rsAuto.Item("PathSave").ToString
@@ -163,7 +161,7 @@ Partial Public Class frmPlanif
                 myWaiter.Show("Chargement des paramètres du RPT...", "CC")
                 Application.DoEvents()
                 Try
-                    LoadRPTParams(strCodeFichier, dgvParams, tvTache, AdocnParams, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.Win)
+                    LoadRPTParams(strCodeExport, dgvParams, tvTache, AdocnParams, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.Win)
                     myWaiter.Close()
                 Catch ex As Exception
                     Throw New Exception("Erreur lors du chargement des paramètres RPT : " & ex.Message, ex)
@@ -183,7 +181,7 @@ Partial Public Class frmPlanif
                     Else
 
                         cbParamSQL.Checked = False
-                        strSQL = "SELECT p.* FROM ""CRParams"" p INNER JOIN ""CRExports"" e ON e.""Code"" = p.""CRExportCode"" AND e.""Code"" = " & CInt(strCodeFichier)
+                        strSQL = "SELECT p.* FROM ""CRParams"" p INNER JOIN ""CRExports"" e ON e.""Code"" = p.""CRExportCode"" AND e.""Code"" = " & CInt(strCodeExport)
                         tabAuto = QueryToDataTable(strSQL, AdocnParams, "ExportRPT")
 
                         ' Stored values are matched to grid rows by the name in column 0; the jump
@@ -215,7 +213,7 @@ suiteP:
                 Try
                     ' Rows without a business-system user are left out here, so this loop handles
                     ' only business-system users.
-                    strSQL = "SELECT u.* FROM ""CRUsers"" u INNER JOIN ""CRExports"" e ON e.""Code"" = u.""CRExportCode"" AND e.""Code"" = " & CInt(strCodeFichier) & " AND u.""UserSAP"" IS NOT NULL"
+                    strSQL = "SELECT u.* FROM ""CRUsers"" u INNER JOIN ""CRExports"" e ON e.""Code"" = u.""CRExportCode"" AND e.""Code"" = " & CInt(strCodeExport) & " AND u.""UserSAP"" IS NOT NULL"
                     tabAuto = QueryToDataTable(strSQL, AdocnParams, "ExportUsers")
 
                     ' Only users already listed in the grid keep their saved flags; saved users
@@ -241,7 +239,7 @@ suiteU:
 
                 Try
                     'emails externes
-                    LoadExternalEmail(strCodeFichier, dgvemail, AdocnParams, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.Win)
+                    LoadExternalEmail(strCodeExport, dgvemail, AdocnParams, B1_CrystalBox_Tools.B1CrystalBox_Tools.enFormManager.Win)
                 Catch ex As Exception
                     Throw New Exception("Erreur lors du chargement des emails externes : " & ex.Message, ex)
                 End Try
@@ -273,7 +271,7 @@ suiteU:
 
                         strSQL = "SELECT ""a"".* FROM ""CRAttachments"" ""a"" " & _
                                 "INNER JOIN ""CRExports"" ""e"" ON ""e"".""Code"" = ""a"".""CRExportCode"" " & _
-                                "AND ""e"".""Code"" = " & CInt(strCodeFichier)
+                                "AND ""e"".""Code"" = " & CInt(strCodeExport)
                         tabAuto = QueryToDataTable(strSQL, AdocnParams, "CRAttachments")
 
                         For Each rsAuto In tabAuto.Rows

@@ -51,15 +51,15 @@ Partial Public Class frmPlanif
     ' Format codes are PDF 1, Word 2, Excel 3, RTF 4. Any other case, including no button checked,
     ' gives 5, and 5 is the only code for which the HTML refresh fields are stored.
     If (rbPDF.Checked) Then
-      pExport.ExportFormatType = 1
+      pExport.ExportFormatType = B1_CrystalBox_Tools.clsExport.enExportFormat.PDF
     ElseIf (rbWord.Checked) Then
-      pExport.ExportFormatType = 2
+      pExport.ExportFormatType = B1_CrystalBox_Tools.clsExport.enExportFormat.Word
     ElseIf (rbExcel.Checked) Then
-      pExport.ExportFormatType = 3
+      pExport.ExportFormatType = B1_CrystalBox_Tools.clsExport.enExportFormat.Excel
     ElseIf (rbRTF.Checked) Then
-      pExport.ExportFormatType = 4
+      pExport.ExportFormatType = B1_CrystalBox_Tools.clsExport.enExportFormat.RTF
     Else
-      pExport.ExportFormatType = 5
+      pExport.ExportFormatType = B1_CrystalBox_Tools.clsExport.enExportFormat.HTML
     End If
 
     pExport.ExportFilePath = Me.tbFicPath.Text
@@ -80,7 +80,7 @@ Partial Public Class frmPlanif
     End If
     Me.tbFicName.BackColor = Nothing
 
-    If (pExport.ExportFormatType = 5) Then
+    If (pExport.ExportFormatType = B1_CrystalBox_Tools.clsExport.enExportFormat.HTML) Then
       ' An empty refresh field falls back to 60. Any text CInt cannot convert throws, and nothing
       ' here catches it, so the exception reaches the caller.
       pExport.ExportHTMLRefresh = CInt(IIf(Me.mtbRefreshHTML.Text = "", "60", Me.mtbRefreshHTML.Text))
