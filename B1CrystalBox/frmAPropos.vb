@@ -4,7 +4,7 @@ Public NotInheritable Class frmAPropos
     ''' Replaces the designer placeholder texts with the assembly attributes each time the dialog
     ''' loads.
     ''' </summary>
-    Private Sub AboutBox1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmAPropos_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Définir le titre de la boîte de dialogue
         Dim ApplicationTitle As String
         ' An empty Title attribute falls back to the assembly name.

@@ -91,7 +91,7 @@ Public Class frmMenuPrincipal
 
                 'Ouverture d'un nouveau CRV singleton
                 CrystalBox_Viewer.Init(CrystalBox_Viewer.enRunMode.ModeApplication, False)
-                ' The viewer is set to standalone mode before each preview, and only an expError
+                ' The viewer is set to standalone mode before each preview, and only a FAILED
                 ' result shows LastErrorString.
                 If CrystalBox_Viewer.DoPreview(OpenFileDialog1.FileName, "") = CrystalBox_Viewer.enExportStatut.FAILED Then
                     MsgBox(CrystalBox_Viewer.LastErrorString)
@@ -140,7 +140,7 @@ Public Class frmMenuPrincipal
 
         'Init de la "dll master" (B1-CrystalBox_Tools)
         If Not B1_CrystalBox_Tools.modMaster.Initialized Then
-            ' Only OK reveals the menu. EcranParam leaves it hidden, and Abort stops the process
+            ' Only NeedFrmMaster reveals the menu. DontNeedFrmMaster leaves it hidden, and NeedToStopApp stops the process
             ' at once with End, so no Close or FormClosing runs.
             Select Case B1_CrystalBox_Tools.modMaster.main("", CrystalBox_Viewer.enRunMode.ModeAuto)
                 Case B1_CrystalBox_Tools.modMaster.enRetourMain.NeedFrmMaster 'Initialisation OK
@@ -161,10 +161,10 @@ Public Class frmMenuPrincipal
     End Sub
 
     ''' <summary>
-    ''' ShowInTaskbar stays False unless the init returned OK, so the menu was never shown and the
+    ''' ShowInTaskbar stays False unless the init returned NeedFrmMaster, so the menu was never shown and the
     ''' preview was the only thing running; the process then ends when that preview closes.
     ''' </summary>
-    Private Sub modmasterForEvent_evtfrmCRVClosed() Handles modmasterForEvent.Preview_Ended
+    Private Sub modmasterForEvent_Preview_Ended() Handles modmasterForEvent.Preview_Ended
         If Me.ShowInTaskbar = False Then
             End
         End If

@@ -19,7 +19,6 @@ Partial Public Class frmPlanif
     Private Sub selectedPlanif()
         Dim rs As ADODB.Recordset
         Dim sql As String
-        Dim aSeq() As Object
         Try
             If tvTache.SelectedNode.Level = 1 And tvTache.SelectedNode.ImageIndex = 1 Then
                 rs = New ADODB.RecordsetClass
@@ -105,8 +104,7 @@ Partial Public Class frmPlanif
                         ' Row layout: file code, an empty export cell, and the delay. The export
                         ' is set after its cell has been prepared.
                         Dim ligneA As Object() = New Object(2) {rs.Fields("CRFileCode").Value, "", rs.Fields("Delays").Value}
-                        aSeq = ligneA
-                        dgvSeq.Rows.Add(aSeq)
+                        dgvSeq.Rows.Add(ligneA)
                         ' The grid keeps its blank new row last, so Count - 2 is the row just
                         ' added.
                         initExportDgvSeq(dgvSeq.Rows.Count - 2, 0)
@@ -150,13 +148,13 @@ Partial Public Class frmPlanif
     ''' </summary>
     Private Function getLastPlanifNode(ByVal CodeTache As String) As TreeNode
         Try
-            Dim removeTT As String = "T" & CodeTache
-            For i As Integer = 0 To tvTache.Nodes(removeTT).Nodes.Count - 1
-                If tvTache.Nodes(removeTT).Nodes(i).ImageIndex = 2 Then
-                    Return tvTache.Nodes(removeTT).Nodes(i - 1)
+            Dim strCodeTache As String = "T" & CodeTache
+            For i As Integer = 0 To tvTache.Nodes(strCodeTache).Nodes.Count - 1
+                If tvTache.Nodes(strCodeTache).Nodes(i).ImageIndex = 2 Then
+                    Return tvTache.Nodes(strCodeTache).Nodes(i - 1)
                 End If
             Next
-            Return tvTache.Nodes(removeTT).Nodes(tvTache.Nodes(removeTT).Nodes.Count - 1)
+            Return tvTache.Nodes(strCodeTache).Nodes(tvTache.Nodes(strCodeTache).Nodes.Count - 1)
         Catch ex As Exception
             MsgBox("getLastPlanifNode : " & ex.Message, MsgBoxStyle.Critical)
             Return Nothing
@@ -318,8 +316,8 @@ Partial Public Class frmPlanif
     ''' </summary>
     Private Function getLastCRFileNode(ByVal CodeTache As String) As TreeNode
         Try
-            Dim removeTT As String = "T" & CodeTache
-            Return tvTache.Nodes(removeTT).Nodes(tvTache.Nodes(removeTT).Nodes.Count - 1)
+            Dim strCodeTache As String = "T" & CodeTache
+            Return tvTache.Nodes(strCodeTache).Nodes(tvTache.Nodes(strCodeTache).Nodes.Count - 1)
         Catch ex As Exception
             MsgBox("getLastCRFile : " & ex.Message, MsgBoxStyle.Critical)
             Return Nothing
@@ -414,9 +412,7 @@ Partial Public Class frmPlanif
     ''' </summary>
     Private Sub cbDatabase_SelectedIndexChanged(sender As System.Object, e As EventArgs) Handles cbDatabase.SelectedIndexChanged
         Try
-            Dim key As String
             Dim rs As ADODB.Recordset = New ADODB.RecordsetClass
-            key = ""
 
             ' loadExport stays True while the connection and the user list load.
             loadExport = True

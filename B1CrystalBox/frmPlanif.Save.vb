@@ -59,7 +59,7 @@ Partial Public Class frmPlanif
             Next
             lCmd.Execute()
         Catch ex As Exception
-            If lRecParamsSMTP.State = 1 Then lRecParamsSMTP.Close()
+            If lRecParamsSMTP.State = ADODB.ObjectStateEnum.adStateOpen Then lRecParamsSMTP.Close()
             MsgBox("SaveParamsSMTPRegToBDD : " + ex.Message)
         End Try
 
@@ -132,7 +132,6 @@ Partial Public Class frmPlanif
 
     Private Sub saveEtatDestinataireEmail()
         Try
-            Dim lRec As New ADODB.Recordset
             'Enregistrement des emails externes
             SaveExternalEmail(-1, dgvemail, AdocnParams, enFormManager.Win)
         Catch ex As Exception
@@ -141,7 +140,6 @@ Partial Public Class frmPlanif
 
         'Enregistrement des utilisateurs SAP
         Try
-            Dim dt As New ADODB.Recordset
             ' A failed save of the SAP users is shown and ends here, without the confirmation below.
             SaveExternalEmail(0, dgvUsersSAP, AdocnParams, enFormManager.Win)
         Catch ex As Exception
@@ -154,7 +152,7 @@ Partial Public Class frmPlanif
 
     Private Sub bEnr_Click(sender As System.Object, e As System.EventArgs) Handles bEnr.Click
         Try
-            Dim lErrStr As String = ""
+            Dim lNodeKey As String = ""
             ' jetonEnCours blocks re-entry while a save runs. Every exit path below sets it back
             ' to False, including the early Exit Sub branches and the Catch. Any new exit must do
             ' the same.
@@ -179,9 +177,9 @@ Partial Public Class frmPlanif
                         End Try
                         ' Tree node keys are a prefix letter plus the code returned by Save: T for
                         ' a task, P for a schedule, F for a report file, E for an export.
-                        lErrStr = "T" + lTask.Save().ToString()
+                        lNodeKey = "T" + lTask.Save().ToString()
                         refreshTree()
-                        tvTache.SelectedNode = tvTache.Nodes(lErrStr)
+                        tvTache.SelectedNode = tvTache.Nodes(lNodeKey)
                     End If
                 Else
                     ' The index is read before refreshTree rebuilds the nodes. Reselecting by
@@ -201,7 +199,7 @@ Partial Public Class frmPlanif
                                 Catch ex As Exception
                                     MsgBox("Le TimeOut de la tâche n'est pas valide et sera de " + lTask.TimeOut.ToString + ".", MsgBoxStyle.Information)
                                 End Try
-                                lErrStr = "T" + lTask.Save().ToString()
+                                lNodeKey = "T" + lTask.Save().ToString()
                                 ' When the handler is called from code with a Nothing sender, the
                                 ' record is saved but the tree is not refreshed or reselected.
                                 If sender Is Nothing Then Exit Select
@@ -216,7 +214,7 @@ Partial Public Class frmPlanif
                                     jetonEnCours = False
                                     Exit Sub
                                 Else
-                                    lErrStr = "P" + lPlanif.Save().ToString
+                                    lNodeKey = "P" + lPlanif.Save().ToString
                                     If sender Is Nothing Then Exit Select
                                     refreshTree()
                                     tvTache.SelectedNode = getLastPlanifNode(lTaskCode)
@@ -235,7 +233,7 @@ Partial Public Class frmPlanif
                                 Else
                                     tbCRFile.BackColor = lColorDefault
                                 End If
-                                lErrStr = "F" + lFile.Save().ToString
+                                lNodeKey = "F" + lFile.Save().ToString
                                 If sender Is Nothing Then Exit Select
                                 refreshTree()
                                 tvTache.SelectedNode = getLastCRFileNode(lTaskCode)
@@ -253,7 +251,7 @@ Partial Public Class frmPlanif
                                     jetonEnCours = False
                                     Exit Sub
                                 Else
-                                    lErrStr = "E" + lExport.Save().ToString
+                                    lNodeKey = "E" + lExport.Save().ToString
                                     If sender Is Nothing Then Exit Select
                                     ' The file code is read before refreshTree replaces the
                                     ' selected node.
@@ -270,7 +268,7 @@ Partial Public Class frmPlanif
                                     jetonEnCours = False
                                     Exit Sub
                                 Else
-                                    lErrStr = "P" + lPlanif.Save().ToString
+                                    lNodeKey = "P" + lPlanif.Save().ToString
                                     If sender Is Nothing Then Exit Select
                                     refreshTree()
                                     tvTache.SelectedNode = tvTache.Nodes("T" + lTaskCode).Nodes(lSelIndex)
@@ -287,7 +285,7 @@ Partial Public Class frmPlanif
                                 Else
                                     tbCRFile.BackColor = lColorDefault
                                 End If
-                                lErrStr = "F" + lFile.Save().ToString
+                                lNodeKey = "F" + lFile.Save().ToString
                                 If sender Is Nothing Then Exit Select
                                 refreshTree()
                                 tvTache.SelectedNode = tvTache.Nodes("T" + lTaskCode).Nodes(lSelIndex)
@@ -298,18 +296,18 @@ Partial Public Class frmPlanif
                         Case 2
                             ' The parent keys are captured before the refresh so the same export
                             ' can be found again in the rebuilt tree.
-                            Dim lSel1 As String = tvTache.SelectedNode.Parent.Parent.Name
-                            Dim lSel2 As String = tvTache.SelectedNode.Parent.Name
+                            Dim lTaskKey As String = tvTache.SelectedNode.Parent.Parent.Name
+                            Dim lFileKey As String = tvTache.SelectedNode.Parent.Name
                             Dim lExport As New clsExport(tvTache.SelectedNode.Name.Replace("E", ""), AdocnParams, enExecMode.Write)
                             lExport.Load()
                             If LoadInExport(lExport) = enRet.checkError Then
                                 jetonEnCours = False
                                 Exit Sub
                             Else
-                                lErrStr = "E" + lExport.Save().ToString
+                                lNodeKey = "E" + lExport.Save().ToString
                                 If sender Is Nothing Then Exit Select
                                 refreshTree()
-                                tvTache.SelectedNode = tvTache.Nodes(lSel1).Nodes(lSel2).Nodes(lSelIndex)
+                                tvTache.SelectedNode = tvTache.Nodes(lTaskKey).Nodes(lFileKey).Nodes(lSelIndex)
                             End If
                     End Select
                 End If
@@ -395,13 +393,13 @@ Partial Public Class frmPlanif
                     cbEachMode.BackColor = lColorDefault
 
                     'Heure de la planif
-                    Dim Minut As String = mtbHour2.Text
+                    Dim lHour As String = mtbHour2.Text
                     ' Only the minutes part is checked for emptiness. An empty hour, or text with
                     ' no colon, throws and is reported through the Catch below.
-                    If Not Minut.Split(":"c)(1) = "" Then
+                    If Not lHour.Split(":"c)(1) = "" Then
                         ' The time is placed on today's date with zero seconds. For example,
                         ' "07:45" becomes today at 07:45:00.
-                        Dim lDateTimeHour As DateTime = New DateTime(Now.Year, Now.Month, Now.Day, CInt(Minut.Split(":"c)(0)), CInt(Minut.Split(":"c)(1)), 0)
+                        Dim lDateTimeHour As DateTime = New DateTime(Now.Year, Now.Month, Now.Day, CInt(lHour.Split(":"c)(0)), CInt(lHour.Split(":"c)(1)), 0)
                         pPlanif.Hour2 = lDateTimeHour
                         mtbHour2.BackColor = lColorDefault
                     Else
@@ -428,8 +426,7 @@ Partial Public Class frmPlanif
                     ' Rows with an empty first cell, such as the grid's new-row line, are skipped.
                     ' Only the first three cells are copied.
                     If r.Cells(0).Value IsNot Nothing Then
-                        Dim lArg1() As Object = {r.Cells(0).Value, r.Cells(1).Value, r.Cells(2).Value}
-                        pPlanif.Seq.Rows.Add(lArg1)
+                        pPlanif.Seq.Rows.Add(r.Cells(0).Value, r.Cells(1).Value, r.Cells(2).Value)
                     End If
                 Next
             End If

@@ -228,7 +228,7 @@ Partial Public Class frmPlanif
 
 #Region "Attachments"
     ' Test pour supprimer les éléments sélectionnés.
-    Private Sub bDel_Click(sender As Object, e As System.EventArgs) Handles bAttachmentDel.Click
+    Private Sub bAttachmentDel_Click(sender As Object, e As System.EventArgs) Handles bAttachmentDel.Click
         ' Deletion happens only when exactly one item is selected; several selected items leave
         ' the list untouched.
         If Me.lvExpAttachment.SelectedItems.Count = 1 Then
@@ -237,9 +237,8 @@ Partial Public Class frmPlanif
     End Sub
 
     ' Afficher dans le Listview les fichiers joints au mail.
-    Private Sub bAdd_Click(sender As System.Object, e As System.EventArgs) Handles bAttachmentAdd.Click
+    Private Sub bAttachmentAdd_Click(sender As System.Object, e As System.EventArgs) Handles bAttachmentAdd.Click
         If OFD_Attachments.ShowDialog = System.Windows.Forms.DialogResult.OK Then
-            Dim drRow As DataRow = Nothing
             For Each sAttach As String In OFD_Attachments.FileNames
                 AddAttachmentToListView(lvExpAttachment, sAttach, B1CrystalBox_Tools.enFormManager.Win)
             Next
@@ -247,7 +246,7 @@ Partial Public Class frmPlanif
     End Sub
 
     ' Affichage d'un attachement.
-    Private Sub bConsult_Click(sender As System.Object, e As System.EventArgs) Handles bAttachmentsConsult.Click
+    Private Sub bAttachmentsConsult_Click(sender As System.Object, e As System.EventArgs) Handles bAttachmentsConsult.Click
         ConsultAttachment(lvExpAttachment, B1CrystalBox_Tools.enFormManager.Win)
     End Sub
 #End Region
@@ -270,8 +269,7 @@ Partial Public Class frmPlanif
         End Try
     End Sub
 
-    'cbService_ExeInThread
-    Private Sub CheckBox1_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles cbService_ExeInThread.CheckedChanged
+    Private Sub cbService_ExeInThread_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles cbService_ExeInThread.CheckedChanged
         Dim prs As New ADODB.RecordsetClass
         ' Every change of Checked, including one made in code, writes to Config at once.
         Dim iCount As Integer = CType(ADOTools.QueryToDataTable("SELECT Count(" & Chr(34) & "Code" & Chr(34) & ") FROM " & Chr(34) & "Config" & Chr(34) & " WHERE " & Chr(34) & "Code" & Chr(34) & " = 1", B1CrystalBox_Tools.AdocnParams, "").Rows(0).Item(0), Integer)
