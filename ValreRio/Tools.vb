@@ -4,44 +4,44 @@ Public Class Tools
 
     Public Shared Function getCrystalTools(ByVal pAppName As String) As ICrystalDefinition
 
-        Dim ciMyLocal As ICrystalDefinition = Nothing
+        Dim crystalTools As ICrystalDefinition = Nothing
         Try
 
             ' Newest runtime first; any exception or Nothing result counts as not found and falls
             ' through to the next older version.
-            ciMyLocal = IXVINOR_CrystalLib_13.CrystalLibTools.init(pAppName)
+            crystalTools = IXVINOR_CrystalLib_13.CrystalLibTools.init(pAppName)
         Catch ex As Exception
-            ciMyLocal = Nothing
+            crystalTools = Nothing
         End Try
 
-        If ciMyLocal Is Nothing Then
+        If crystalTools Is Nothing Then
             Try
 
-                ciMyLocal = IXVINOR_CrystalLib_12.CrystalLibTools.init(pAppName)
+                crystalTools = IXVINOR_CrystalLib_12.CrystalLibTools.init(pAppName)
             Catch ex As Exception
-                ciMyLocal = Nothing
+                crystalTools = Nothing
             End Try
 
         End If
 
 
-        If ciMyLocal Is Nothing Then
+        If crystalTools Is Nothing Then
 
             Try
 
-                ciMyLocal = IXVINOR_CrystalLib_10.CrystalLibTools.init(pAppName)
+                crystalTools = IXVINOR_CrystalLib_10.CrystalLibTools.init(pAppName)
             Catch ex As Exception
-                ciMyLocal = Nothing
+                crystalTools = Nothing
             End Try
         End If
 
-        If ciMyLocal Is Nothing Then
+        If crystalTools Is Nothing Then
 
             ' Reached only when versions 13, 12 and 10 all failed.
             Throw New Exception("Aucun Runtime CrystalReport n'a été détecté sur le poste")
         End If
 
-        Return ciMyLocal
+        Return crystalTools
     End Function
 
     Public Shared Function RuntimeCrystalReportVersion(ByVal pAppName As String) As String
