@@ -96,7 +96,7 @@ Partial Public Class CrystalBox_Viewer
     Public Shared Function ApplySet(ByRef pReport As GarreVik.ICrystalDefinition.ICrystalReport, Optional ByVal pCommand As String = "") As Boolean
         Dim sDb As String = "", sLg As String = "", sPw As String = "", sSvr As String = ""
         Dim sMode As String, ParamName As String, ParamValue As String, ParamTooSet As String, ParamText As String
-        Dim BoolAuthWin As Boolean = False, ModeCnx As GarreVik.ICrystalDefinition.ICrystalReport.en_ModeCnx = 0
+        Dim BoolAuthWin As Boolean = False, ModeCnx As GarreVik.ICrystalDefinition.ICrystalReport.en_ModeCnx = GarreVik.ICrystalDefinition.ICrystalReport.en_ModeCnx.MSSQL
         ' An empty pCommand means the process command line is parsed.
         If pCommand = "" Then pCommand = Command()
         pReport.ReplaceConType = GarreVik.ICrystalDefinition.ICrystalReport.en_ReplaceConType.en_All
