@@ -95,7 +95,7 @@ Partial Public Class CrystalBox_Viewer
     ''' <param name="pCommand">Si vide, utilisation de Command</param>
     Public Shared Function ApplySet(ByRef pReport As GarreVik.ICrystalDefinition.ICrystalReport, Optional ByVal pCommand As String = "") As Boolean
         Dim sDb As String = "", sLg As String = "", sPw As String = "", sSvr As String = ""
-        Dim sMode As String, ParamName As String, ParamValue As String, ParamTooSet As String, ParamText As String
+        Dim sMode As String, ParamName As String, ParamValue As String, ParamsToSet As String, ParamText As String
         Dim BoolAuthWin As Boolean = False, ModeCnx As GarreVik.ICrystalDefinition.ICrystalReport.en_ModeCnx = GarreVik.ICrystalDefinition.ICrystalReport.en_ModeCnx.MSSQL
         ' An empty pCommand means the process command line is parsed.
         If pCommand = "" Then pCommand = Command()
@@ -175,11 +175,11 @@ Partial Public Class CrystalBox_Viewer
             End If
         End If
 
-        ParamTooSet = pCommand
+        ParamsToSet = pCommand
         ' The loop only runs while "/setparm:" is found at an index above zero, so a marker at the
         ' very start of the text is not processed.
-        While ParamTooSet.IndexOf("/setparm:") > 0
-            ParamText = ParamTooSet.Substring(ParamTooSet.IndexOf("/setparm:") + "/setparm:".Length).Trim
+        While ParamsToSet.IndexOf("/setparm:") > 0
+            ParamText = ParamsToSet.Substring(ParamsToSet.IndexOf("/setparm:") + "/setparm:".Length).Trim
             ' With /debug each parameter is shown in a blocking message box, so this is only
             ' usable when someone is at the screen.
             If pCommand.IndexOf("/debug") > -1 Then MsgBox(ParamText)
@@ -224,7 +224,7 @@ Partial Public Class CrystalBox_Viewer
             End Try
             ' This moves past the current marker so the next pass reaches the following
             ' "/setparm:". Without it the loop would repeat the same parameter.
-            ParamTooSet = ParamTooSet.Substring(ParamTooSet.IndexOf("/setparm:") + "/setparm:".Length)
+            ParamsToSet = ParamsToSet.Substring(ParamsToSet.IndexOf("/setparm:") + "/setparm:".Length)
         End While
 
         Return True
