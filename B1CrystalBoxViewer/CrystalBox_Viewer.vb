@@ -212,8 +212,8 @@ Partial Public Class CrystalBox_Viewer
             Catch ex As System.Exception
                 ' The first parameter that cannot be set stops the loop, so later parameters are
                 ' not applied. The message is kept for the caller in LastErrorString.
-                _LastErrorString = "Impossible d'attribuer la valeur '" & ParamValue.ToString & _
-                                   "' au paramètre " & ParamName.ToString & " : " & ex.Message & vbCrLf & _
+                _LastErrorString = "Impossible d'attribuer la valeur '" & ParamValue & _
+                                   "' au paramètre " & ParamName & " : " & ex.Message & vbCrLf & _
                                    "(" & ParamText & ")"
                 If (_RunMode = enRunMode.ModeService) OrElse _
                    ((_RunMode = enRunMode.ModeAuto) AndAlso (pCommand <> Command)) Then
