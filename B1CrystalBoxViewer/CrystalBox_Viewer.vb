@@ -233,7 +233,7 @@ Partial Public Class CrystalBox_Viewer
     ''' <summary>Chargement du rapport, application des paramètres, affichage de l'aperçu dans un thread différent</summary>
     ''' <param name="pFileName">Chemin du fichier, si vide utilisation de Command</param>
     Public Shared Function DoPreview(Optional ByVal pFileName As String = "", Optional ByVal pCommand As String = "") As enExportStatut
-        Dim pReport As GarreVik.ICrystalDefinition.ICrystalReport, oFrmPreview As frmPreview
+        Dim pReport As GarreVik.ICrystalDefinition.ICrystalReport, oPreview As clsPreview
 
         ' In auto mode only the process command line may be previewed; an empty pCommand stands
         ' for it.
@@ -262,17 +262,17 @@ Partial Public Class CrystalBox_Viewer
             Throw
         End Try
 
-        oFrmPreview = New frmPreview
-        oFrmPreview.report = pReport
+        oPreview = New clsPreview
+        oPreview.report = pReport
         ' The viewer needs an STA thread. DoPreview returns OK as soon as the thread starts, not
         ' when the preview closes.
-        Dim t As Thread = New Thread(AddressOf oFrmPreview.ShowInThread)
+        Dim t As Thread = New Thread(AddressOf oPreview.ShowInThread)
         t.SetApartmentState(System.Threading.ApartmentState.STA)
         t.Start()
         DoPreview = enExportStatut.OK
     End Function
 
-    Private Class frmPreview
+    Private Class clsPreview
         Public report
         ''' <summary>
         ''' Preview_Ended is raised on this preview thread after the report is disposed, so handlers
