@@ -98,15 +98,15 @@ Public Class frmParams
 
         Try
             ' mail du support
-            Dim sData As String = IXVINOR_ClassLib.Objets.InputBox("Adresse email du support : ", "Test d'envoi d'email", "", False)
+            Dim sSupportMail As String = IXVINOR_ClassLib.Objets.InputBox("Adresse email du support : ", "Test d'envoi d'email", "", False)
 
-            If Not IsStrEmailValid(sData) Then
+            If Not IsStrEmailValid(sSupportMail) Then
                 MsgBox("Le mail de support n'est pas une adresse email valide !", MsgBoxStyle.Exclamation)
                 Exit Sub
             End If
 
             ' The values on screen are used, not the saved ones, so a test can run before OK.
-            Dim oEmail As New MG2S_Mail.MailTools(tExpediteur.Text, sData, "[" & AppName & "] Test d'envoi d'email", "Ceci est un message de test.", tServeurSMTP.Text, tLoginSMTP.Text, tPasswordSMTP.Text, False, Nothing, cUseSSL.Checked)
+            Dim oEmail As New MG2S_Mail.MailTools(tExpediteur.Text, sSupportMail, "[" & AppName & "] Test d'envoi d'email", "Ceci est un message de test.", tServeurSMTP.Text, tLoginSMTP.Text, tPasswordSMTP.Text, False, Nothing, cUseSSL.Checked)
 
             Try
                 If oEmail.Send(False) Then
