@@ -86,7 +86,7 @@ Public Class XMLHelper
             ' Static locals of an instance method are kept per object. The bridge object and the
             ' cache of UDF types live as long as this document, and the cache is keyed by field
             ' name only.
-            Static XmlExportTypeFYI As SAPbobsCOM.Recordset = Nothing
+            Static rsFieldTypes As SAPbobsCOM.Recordset = Nothing
             Static SBObob As SAPbobsCOM.SBObob = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoBridge)
             Static htTypesOfFields As Hashtable = Nothing
 
@@ -98,13 +98,13 @@ Public Class XMLHelper
                         'UDF
                         If htTypesOfFields Is Nothing Then htTypesOfFields = New Hashtable
                         If Not htTypesOfFields.ContainsKey(pProperty) Then
-                            If XmlExportTypeFYI Is Nothing Then
-                                XmlExportTypeFYI = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+                            If rsFieldTypes Is Nothing Then
+                                rsFieldTypes = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                                 ' A WHERE 1=2 query returns no rows but exposes the column types.
                                 ' Header UDF types are always read from OQUT, whatever DocType is.
-                                XmlExportTypeFYI.DoQuery("SELECT * FROM OQUT WHERE 1=2")
+                                rsFieldTypes.DoQuery("SELECT * FROM OQUT WHERE 1=2")
                             End If
-                            htTypesOfFields.Add(pProperty, XmlExportTypeFYI.Fields.Item(pProperty).Type)
+                            htTypesOfFields.Add(pProperty, rsFieldTypes.Fields.Item(pProperty).Type)
                         End If
                         ' 1899-12-30 and Date.MinValue both mean "no date" and are written as an
                         ' empty string. Here the value is cast with no IsDate check, so a non-date
@@ -538,7 +538,7 @@ Public Class XMLHelper
         End Sub
 
         Public Overridable Sub SetProp(ByVal pProperty As String, ByVal pVal As String, Optional ByVal pTranslateEnum As Boolean = True, Optional ByVal pReformatDate As Boolean = True)
-            Static XmlExportTypeFYI As SAPbobsCOM.Recordset = Nothing
+            Static rsFieldTypes As SAPbobsCOM.Recordset = Nothing
             Static SBObob As SAPbobsCOM.SBObob = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoBridge)
             Static htTypesOfFields As Hashtable = Nothing
 
@@ -549,11 +549,11 @@ Public Class XMLHelper
                         'UDF
                         If htTypesOfFields Is Nothing Then htTypesOfFields = New Hashtable
                         If Not htTypesOfFields.ContainsKey(pProperty) Then
-                            If XmlExportTypeFYI Is Nothing Then
-                                XmlExportTypeFYI = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-                                XmlExportTypeFYI.DoQuery("SELECT * FROM " & Chr(34) & _Table & Chr(34) & " WHERE 1=2")
+                            If rsFieldTypes Is Nothing Then
+                                rsFieldTypes = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+                                rsFieldTypes.DoQuery("SELECT * FROM " & Chr(34) & _Table & Chr(34) & " WHERE 1=2")
                             End If
-                            htTypesOfFields.Add(pProperty, XmlExportTypeFYI.Fields.Item(pProperty).Type)
+                            htTypesOfFields.Add(pProperty, rsFieldTypes.Fields.Item(pProperty).Type)
                         End If
                         If pReformatDate AndAlso htTypesOfFields(pProperty) = SAPbobsCOM.BoFieldTypes.db_Date Then
                             'UDF de type DATE
