@@ -35,8 +35,8 @@ Public Class XMLHelper
             LoadFromXMLString("<BOM><BO><AdmInfo><Object>" & CInt(pDocType).ToString & "</Object><Version>2</Version></AdmInfo><Documents><row></row></Documents><Document_Lines></Document_Lines></BO></BOM>")
 
             Dim Aduo() As String
-            For Each DimStr As String In _strCorrespTaxAdr.Split(",")
-                Aduo = DimStr.Split("=")
+            For Each PairStr As String In _strCorrespTaxAdr.Split(",")
+                Aduo = PairStr.Split("=")
                 ' Names are trimmed because of the spaces after the commas. The ContainsKey guards
                 ' stop a repeated pair from making Hashtable.Add throw.
                 If Not htCorrespTaxAdr.ContainsKey(Aduo(0).Trim) Then htCorrespTaxAdr.Add(Aduo(0).Trim, Aduo(1).Trim)
@@ -193,9 +193,9 @@ Public Class XMLHelper
         ''' </summary>
         Private Function UseRDR12() As Boolean
             UseRDR12 = False
-            Dim DimNamesF As String = "StreetS, BlockS, BuildingS, CityS, ZipCodeS, StateS, CountryS, StreetB, BlockB, BuildingB, CityB, ZipCodeB, StateB, CountryB".Replace(" ", "")
-            For Each DimNameF As String In DimNamesF.Split(",")
-                If TaxExtension.PropExists(DimNameF) Then
+            Dim AddressFieldNames As String = "StreetS, BlockS, BuildingS, CityS, ZipCodeS, StateS, CountryS, StreetB, BlockB, BuildingB, CityB, ZipCodeB, StateB, CountryB".Replace(" ", "")
+            For Each AddressFieldName As String In AddressFieldNames.Split(",")
+                If TaxExtension.PropExists(AddressFieldName) Then
                     Return True
                 End If
             Next
