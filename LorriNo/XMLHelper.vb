@@ -427,8 +427,7 @@ Public Class XMLHelper
         End Sub
 
         Public Function Update(Optional pAutoVerif As Boolean = True) As Integer
-            Dim strTMP As String, NewDoc As SAPbobsCOM.Documents, DocXML As Xml.XmlDocument
-            strTMP = My.Computer.FileSystem.SpecialDirectories.Temp & "\~OPT1" & Format(Date.Now, "yyyyMMddhhmmssffff") & ".TMP"
+            Dim NewDoc As SAPbobsCOM.Documents, DocXML As Xml.XmlDocument
 
             SBOcomp.XmlExportType = SAPbobsCOM.BoXmlExportTypes.xet_ExportImportMode
             NewDoc = SBOcomp.GetBusinessObject(DocType)
