@@ -129,7 +129,7 @@ Public Class clsEcotaxe
 
     Private Shared Function CheckInstallUDO() As Boolean
         Try
-            Dim lXml As String
+            Dim lFMSName As String
             Dim lResult As Boolean
             Dim lOPT1_EcotaxeUDO As SAPbobsCOM.UserObjectsMD
             Dim lxmlDoc As Xml.XmlDocument
@@ -167,11 +167,11 @@ Public Class clsEcotaxe
             lOPT1_EcotaxeUDO = Nothing
 
             ' Récuperation du Frais de port associé
-            lXml = "UDO \ Fret SAP associé"
+            lFMSName = "UDO \ Fret SAP associé"
             ' This formatted search is checked on every call, whether or not the UDO was just
             ' created. A non-zero return is an error.
-            If SBOTools.CheckFormatedSearch(clsEcotaxe.CategoryFMS, lXml, My.Resources.resEcotaxes.FMS_UDOExpnsCode, "UDO_FT_OPT1_ECOTAXE", "18_U_E", "-1", Nothing, True) <> 0 Then
-                Throw New Exception("Erreur sur " & lXml & " : " & SBOTools.SBOcomp.GetLastErrorDescription)
+            If SBOTools.CheckFormatedSearch(clsEcotaxe.CategoryFMS, lFMSName, My.Resources.resEcotaxes.FMS_UDOExpnsCode, "UDO_FT_OPT1_ECOTAXE", "18_U_E", "-1", Nothing, True) <> 0 Then
+                Throw New Exception("Erreur sur " & lFMSName & " : " & SBOTools.SBOcomp.GetLastErrorDescription)
             End If
 
             Return lResult
