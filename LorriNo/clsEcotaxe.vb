@@ -488,9 +488,9 @@ Public Class clsEcotaxe
         Try
             Dim lNbFrets As Integer
             Dim lOBJECTS As Collection
-            Dim lTables As Collection
-            Dim lFMSCodes As Collection
-            Dim lFMSNames As Collection
+            Dim lExpnsCodeCols As Collection
+            Dim lVatCodeCols As Collection
+            Dim lAmountCols As Collection
             Dim lObject As Duplet
             Dim lNum As Integer
             Dim lFMSName As Object
@@ -499,23 +499,23 @@ Public Class clsEcotaxe
             ' - Cela permet de définir des constantes dans de la collection et de souplifier la construction des FMS
             lNbFrets = 3
 
-            lTables = New Collection
-            ' Keys are strings, so a lookup like lTables(lNum.ToString) goes by key. Passing an
+            lExpnsCodeCols = New Collection
+            ' Keys are strings, so a lookup like lExpnsCodeCols(lNum.ToString) goes by key. Passing an
             ' Integer to a Collection would index by 1-based position instead. Freight numbers 1
             ' to 3 must keep the same key in all three collections.
-            lTables.Add("111", "1")
-            lTables.Add("115", "2")
-            lTables.Add("119", "3")
+            lExpnsCodeCols.Add("111", "1")
+            lExpnsCodeCols.Add("115", "2")
+            lExpnsCodeCols.Add("119", "3")
 
-            lFMSNames = New Collection
-            lFMSNames.Add("112", "1")
-            lFMSNames.Add("116", "2")
-            lFMSNames.Add("120", "3")
+            lAmountCols = New Collection
+            lAmountCols.Add("112", "1")
+            lAmountCols.Add("116", "2")
+            lAmountCols.Add("120", "3")
 
-            lFMSCodes = New Collection
-            lFMSCodes.Add("127", "1")
-            lFMSCodes.Add("133", "2")
-            lFMSCodes.Add("145", "3")
+            lVatCodeCols = New Collection
+            lVatCodeCols.Add("127", "1")
+            lVatCodeCols.Add("133", "2")
+            lVatCodeCols.Add("145", "3")
 
             lOBJECTS = New Collection
             ' Code is the form ID the search is attached to. Value is the header table name that
@@ -533,14 +533,14 @@ Public Class clsEcotaxe
                     If SBOTools.CheckFormatedSearch(clsEcotaxe.CategoryFMS, lFMSName, _
                                                     My.Resources.resEcotaxes.FMS_GetExpnsCode.Replace("@[FretNum]", lNum.ToString).Replace("@[Table]", lObject.Value).Replace("@[Table12]", Microsoft.VisualBasic.Right(lObject.Value, lObject.Value.Length - 1) & "12"), _
                                                     lObject.Code, _
-                                                    "38", lTables(lNum.ToString), "1", True) <> 0 Then Throw New Exception("Erreur sur " & lFMSName & " : " & SBOTools.SBOcomp.GetLastErrorDescription)
+                                                    "38", lExpnsCodeCols(lNum.ToString), "1", True) <> 0 Then Throw New Exception("Erreur sur " & lFMSName & " : " & SBOTools.SBOcomp.GetLastErrorDescription)
 
                     lFMSName = lObject.Value & " / Fret " & lNum.ToString & " (DI)"
 
                     If SBOTools.CheckFormatedSearch(clsEcotaxe.CategoryFMS, lFMSName, _
                                                     My.Resources.resEcotaxes.FMS_GetUnitPrice.Replace("@[FretNum]", lNum.ToString).Replace("@[Table]", lObject.Value).Replace("@[Table12]", Microsoft.VisualBasic.Right(lObject.Value, lObject.Value.Length - 1) & "12"), _
                                                     lObject.Code, _
-                                                    "38", lFMSNames(lNum.ToString), "21", True) <> 0 Then Throw New Exception("Erreur sur " & lFMSName & " : " & SBOTools.SBOcomp.GetLastErrorDescription)
+                                                    "38", lAmountCols(lNum.ToString), "21", True) <> 0 Then Throw New Exception("Erreur sur " & lFMSName & " : " & SBOTools.SBOcomp.GetLastErrorDescription)
 
                     lFMSName = lObject.Value & " / Fret" & lNum.ToString & " - code TVA"
 
@@ -550,7 +550,7 @@ Public Class clsEcotaxe
                     If SBOTools.CheckFormatedSearch(clsEcotaxe.CategoryFMS, lFMSName.Replace(lNum.ToString, ""), _
                                                     IIf(SBOTools.IsB1HVersion, My.Resources.resEcotaxes.FMS_GetVATCode_HANA, My.Resources.resEcotaxes.FMS_GetVATCode_MSSQL).Replace("@[Table]", lObject.Value), _
                                                     lObject.Code, _
-                                                    "38", lFMSCodes(lNum.ToString), lTables(lNum.ToString), True) <> 0 Then Throw New Exception("Erreur sur " & lFMSName & " : " & SBOTools.SBOcomp.GetLastErrorDescription)
+                                                    "38", lVatCodeCols(lNum.ToString), lExpnsCodeCols(lNum.ToString), True) <> 0 Then Throw New Exception("Erreur sur " & lFMSName & " : " & SBOTools.SBOcomp.GetLastErrorDescription)
                 Next
 
                 lFMSName = "Doc / Exclusion Ecotaxe"
