@@ -493,7 +493,7 @@ Public Class clsEcotaxe
             Dim lAmountCols As Collection
             Dim lObject As Duplet
             Dim lNum As Integer
-            Dim lFMSName As Object
+            Dim lFMSName As String
 
             ' Construction de la collection des FMS à installer
             ' - Cela permet de définir des constantes dans de la collection et de souplifier la construction des FMS
