@@ -119,15 +119,15 @@ Public Class XMLHelper
                         End If
                     ElseIf pTranslateEnum AndAlso Not pProperty.StartsWith("U_") AndAlso IDoc.GetProperty(pProperty).PropertyType.Name.EndsWith("Enum") Then
                         'on reconvertie la valeur de la EnumValue en valeur de la table, pour pouvoir traiter le champ dans l'import via SBObob
-                        Dim MyEnumGetType As Type = Type.GetType("SAPbobsCOM." & IDoc.GetProperty(pProperty).PropertyType.Name & ",Interop.SAPbobsCOM", False, True)
+                        Dim EnumType As Type = Type.GetType("SAPbobsCOM." & IDoc.GetProperty(pProperty).PropertyType.Name & ",Interop.SAPbobsCOM", False, True)
                         ' The value is taken as a database value first and stored as the enum
                         ' member name. If the bridge rejects it, it is treated as the numeric enum
                         ' value; a non-numeric string then throws from CInt.
                         Try
-                            pVal = System.Enum.GetName(MyEnumGetType, SBObob.ConvertValidValueToEnumValue(IDoc.GetProperty(pProperty).PropertyType.Name, pVal))
+                            pVal = System.Enum.GetName(EnumType, SBObob.ConvertValidValueToEnumValue(IDoc.GetProperty(pProperty).PropertyType.Name, pVal))
                         Catch ex As Exception
                             AddLog("XMLHelper.clsDocument.SetProp(" & pProperty & "," & pVal & ") : ConvertValidValueToEnumValue a échoué, on considère que c'est une EnumValue qui a été transmise ; pour de meilleurs performance, systématiquement envoyer la valeur présente en base et non la valeur de la EnumValue. (" & ex.Message & ")", AddLogLevel.Error)
-                            pVal = System.Enum.GetName(MyEnumGetType, CInt(pVal))
+                            pVal = System.Enum.GetName(EnumType, CInt(pVal))
                         End Try
                     ElseIf pReformatDate AndAlso IDoc.GetProperty(pProperty).PropertyType.Name = "DateTime" Then
                         'champ normal de type DATE
@@ -170,8 +170,8 @@ Public Class XMLHelper
             ' name must be a property of IDocuments for the reflection lookup to succeed.
             If pTranslateEnum AndAlso Not pProperty.StartsWith("U_") AndAlso IDoc.GetProperty(pProperty).PropertyType.Name.EndsWith("Enum") Then
                 'on convertie la valeur de la table en valeur de la EnumValue
-                Dim MyEnumGetType As Type = Type.GetType("SAPbobsCOM." & IDoc.GetProperty(pProperty).PropertyType.Name & ",Interop.SAPbobsCOM", False, True)
-                GetProp = System.Enum.Parse(MyEnumGetType, GetProp)
+                Dim EnumType As Type = Type.GetType("SAPbobsCOM." & IDoc.GetProperty(pProperty).PropertyType.Name & ",Interop.SAPbobsCOM", False, True)
+                GetProp = System.Enum.Parse(EnumType, GetProp)
             End If
         End Function
 
@@ -564,12 +564,12 @@ Public Class XMLHelper
                         End If
                     ElseIf pTranslateEnum AndAlso Not pProperty.StartsWith("U_") AndAlso _Type.GetProperty(pProperty).PropertyType.Name.EndsWith("Enum") Then
                         'on reconvertie la valeur de la EnumValue en valeur de la table, pour pouvoir traiter le champ dans l'import via SBObob
-                        Dim MyEnumGetType As Type = Type.GetType("SAPbobsCOM." & _Type.GetProperty(pProperty).PropertyType.Name & ",Interop.SAPbobsCOM", False, True)
+                        Dim EnumType As Type = Type.GetType("SAPbobsCOM." & _Type.GetProperty(pProperty).PropertyType.Name & ",Interop.SAPbobsCOM", False, True)
                         Try
-                            pVal = System.Enum.GetName(MyEnumGetType, SBObob.ConvertValidValueToEnumValue(_Type.GetProperty(pProperty).PropertyType.Name, pVal))
+                            pVal = System.Enum.GetName(EnumType, SBObob.ConvertValidValueToEnumValue(_Type.GetProperty(pProperty).PropertyType.Name, pVal))
                         Catch ex As Exception
                             AddLog("XMLHelper.clsDocument.SetProp(" & pProperty & "," & pVal & ") : ConvertValidValueToEnumValue a échoué, on considère que c'est une EnumValue qui a été transmise ; pour de meilleurs performance, systématiquement envoyer la valeur présente en base et non la valeur de la EnumValue. (" & ex.Message & ")", AddLogLevel.Error)
-                            pVal = System.Enum.GetName(MyEnumGetType, CInt(pVal))
+                            pVal = System.Enum.GetName(EnumType, CInt(pVal))
                         End Try
                     ElseIf pReformatDate AndAlso _Type.GetProperty(pProperty).PropertyType.Name = "DateTime" Then
                         'champ normal de type DATE
