@@ -32,7 +32,7 @@ Partial Public Class clsPlanif
                 Me.Sunday = Not IsDBNull(Rs.Fields("Sunday").Value) AndAlso CBool(Rs.Fields("Sunday").Value)
                 Me.Hour2 = If(IsDBNull(Rs.Fields("Hour2").Value), Nothing, CDate(Rs.Fields("Hour2").Value))
                 Me.LastExecution = If(IsDBNull(Rs.Fields("LastExecution").Value), Nothing, CDate(Rs.Fields("LastExecution").Value))
-                Me.DateRunnigExecution = If(IsDBNull(Rs.Fields("DateRunningExecution").Value), Nothing, CDate(Rs.Fields("DateRunningExecution").Value))
+                Me.DateRunningExecution = If(IsDBNull(Rs.Fields("DateRunningExecution").Value), Nothing, CDate(Rs.Fields("DateRunningExecution").Value))
                 Rs.Close()
 
                 Me.Seq = New DataTable

@@ -23,7 +23,7 @@ Public Class clsPlanif
     Public Sunday As Boolean
     Public Hour2 As Date
     Public LastExecution As Date
-    Public DateRunnigExecution As Date
+    Public DateRunningExecution As Date
 
     Public Seq As DataTable
 
@@ -241,7 +241,7 @@ Public Class clsPlanif
 
                 ' Marks the schedule as running in the database. Every exit path below, including
                 ' the error handler, clears DateRunningExecution again.
-                Me.DateRunnigExecution = Now
+                Me.DateRunningExecution = Now
                 Dim Sql As String = "UPDATE ""Planifications"" SET ""DateRunningExecution"" = current_timestamp WHERE ""Code"" = " & SqlNumber(Me.Code)
                 AddLogForQuery(Methode, Sql, "IXVINOR_CrystalParams")
                 Rs.Open(Sql, Me.cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
