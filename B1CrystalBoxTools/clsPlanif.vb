@@ -124,8 +124,8 @@ Public Class clsPlanif
 
                 rs.Open(Sql, Me.cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
-                Dim num As Integer
-                num = rs.Fields("MaxCode").Value
+                Dim iNewCode As Integer
+                iNewCode = rs.Fields("MaxCode").Value
 
                 rs.Close()
                 'Gestion de la séquence de l'export
@@ -136,13 +136,13 @@ Public Class clsPlanif
 
                         For i As Integer = 0 To Me.Seq.Rows.Count - 1
                             Sql = "INSERT INTO ""Sequences""(""PlanifCode"", ""CRExportCode"", ""Delays"") "
-                            Sql = Sql & "VALUES(" & num.ToString & ", " & SqlNumber(Me.Seq.Rows(i)("Export")) & ", " & SqlNumber(Me.Seq.Rows(i)("Delais")) & ")"
+                            Sql = Sql & "VALUES(" & iNewCode.ToString & ", " & SqlNumber(Me.Seq.Rows(i)("Export")) & ", " & SqlNumber(Me.Seq.Rows(i)("Delais")) & ")"
                             rs.Open(Sql, Me.cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                         Next
 
                     End If
                 End If
-                Return num
+                Return iNewCode
             End If
 
         Catch ex As Exception
