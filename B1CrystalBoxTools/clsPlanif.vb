@@ -312,7 +312,7 @@ Public Class clsPlanif
                     If Me.Seq Is Nothing = False Then
                         If Me.Seq.Rows.Count > 0 And Me.Seq.Columns.Count > 2 Then
                             AddLog(Methode, "Avec une séquence d'exports", En_LogDetail.Detail)
-                            Dim ex As clsExport = Nothing
+                            Dim oExport As clsExport = Nothing
                             Dim ExportCode As String
                             Dim i As Integer
                             ' Exports run in the order of the Seq rows, each followed by the wait
@@ -320,20 +320,20 @@ Public Class clsPlanif
                             For i = 0 To Me.Seq.Rows.Count - 1
                                 ExportCode = Me.Seq.Rows(i)("Export").ToString
                                 AddLog(Methode, "Récupération de l'export n°" & ExportCode, En_LogDetail.Detail)
-                                ex = New clsExport(ExportCode, Me.cnADO, Me.ExecutionMode)
+                                oExport = New clsExport(ExportCode, Me.cnADO, Me.ExecutionMode)
 
-                                ex.Load()
+                                oExport.Load()
                                 Try
                                     'on démare l'export
-                                    AddLog(Methode, "Exécution de l'export n°" & ExportCode & " (" & ex.Name & ")", En_LogDetail.Info)
-                                    ex.Execute()
-                                Catch exec As Exception
-                                    AddLog(Methode, "Erreur lors de l'exécution de l'export n°" & ExportCode & " (" & ex.Name & ") : " & exec.Message & exec.StackTrace, En_LogDetail.Erreur)
+                                    AddLog(Methode, "Exécution de l'export n°" & ExportCode & " (" & oExport.Name & ")", En_LogDetail.Info)
+                                    oExport.Execute()
+                                Catch ex As Exception
+                                    AddLog(Methode, "Erreur lors de l'exécution de l'export n°" & ExportCode & " (" & oExport.Name & ") : " & ex.Message & ex.StackTrace, En_LogDetail.Erreur)
                                     ' In Auto mode the first failing export stops the rest of the
                                     ' sequence and goes to the outer handler. In other modes the
                                     ' error is logged and the next export still runs.
                                     If Me.ExecutionMode = enExecMode.Auto Then
-                                        Throw New Exception(exec.Message)
+                                        Throw New Exception(ex.Message)
                                     End If
                                 End Try
                                 ' Set even when the export just failed, because it sits after the
