@@ -156,7 +156,7 @@ Public Class clsPlanif
             Dim rs As New ADODB.Recordset
 
 
-            Dim Sql As Object
+            Dim Sql As String
             Sql = "UPDATE ""Planifications"" SET ""ExecMode"" = " & Me.ExecMode.ToString & ", "
             ' Switching a schedule to mode 1 nulls every calendar column, and the Else branch
             ' nulls the fields that the chosen EachMode does not use. No stale value from an

@@ -97,7 +97,7 @@ Public Class clsTask
         Try
             ' With an empty Code, Load does nothing and leaves Name and TimeOut unchanged.
             If Me.Code <> "" Then
-                Dim Query As Object = "SELECT ""Name"", COALESCE(""PlanifTimeOut"", 60) AS ""PlanifTimeOut"" FROM ""Tasks"" WHERE ""Code"" = " & CInt(Me.Code).ToString
+                Dim Query As String = "SELECT ""Name"", COALESCE(""PlanifTimeOut"", 60) AS ""PlanifTimeOut"" FROM ""Tasks"" WHERE ""Code"" = " & CInt(Me.Code).ToString
                 Rs.Open(Query, cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Rs.EOF = True Then
                     Rs.Close()
