@@ -85,7 +85,7 @@ Public Class clsParamsRPT
             While Not oRs.EOF
                 ' A DBNull field gives "" through ToString, so a null value loads as an empty
                 ' string.
-                Add(oRs.Fields("Params").Value.ToString, DirectCast(oRs.Fields("ParamsValues").Value.ToString, String))
+                Add(oRs.Fields("Params").Value.ToString, oRs.Fields("ParamsValues").Value.ToString)
                 oRs.MoveNext()
             End While
             oRs.Close()
