@@ -174,7 +174,7 @@ Public Class clsExport
             ' and is scanned too. Every public String field must be non-Nothing here, because
             ' ToString is called on each value.
             For Each itemInfo As System.Reflection.FieldInfo In Me.GetType.GetFields
-                If (itemInfo.FieldType Is GetType(String)) AndAlso ((itemInfo.IsStatic) = (False)) Then
+                If (itemInfo.FieldType Is GetType(String)) AndAlso Not itemInfo.IsStatic Then
                     Dim strObjet As String = itemInfo.GetValue(Me).ToString
                     If strObjet.Contains("$") Then
                         Dim intIdx As Integer = strObjet.IndexOf("$", 0)
