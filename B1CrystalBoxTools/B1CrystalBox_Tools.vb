@@ -550,9 +550,9 @@ Partial Public Class B1CrystalBox_Tools
                     ' that last row, and then a new empty row is appended for the next call. The
                     ' grid must hold at least one row before the first call.
                     Dim iNewLine As Integer = gAttachments.DataTable.Rows.Count - 1
-                    gAttachments.DataTable.SetValue("FileName", (iNewLine), oFile.Name)
-                    gAttachments.DataTable.SetValue("FilePath", (iNewLine), oFile.Directory.FullName)
-                    gAttachments.DataTable.SetValue("LastUpdateDate", (iNewLine), oFile.LastWriteTime.ToString("dd/MM/yyyy HH:mm:ss"))
+                    gAttachments.DataTable.SetValue("FileName", iNewLine, oFile.Name)
+                    gAttachments.DataTable.SetValue("FilePath", iNewLine, oFile.Directory.FullName)
+                    gAttachments.DataTable.SetValue("LastUpdateDate", iNewLine, oFile.LastWriteTime.ToString("dd/MM/yyyy HH:mm:ss"))
                     gAttachments.DataTable.Rows.Add()
             End Select
         Else
