@@ -709,11 +709,10 @@ Partial Public Class B1CrystalBox_Tools
     Public Shared Function CodesChildrenSelected(pTreeView As SAPbouiCOM.Grid) As String()
         Try
             ' Three empty strings are returned when nothing is selected or no leaf is found.
-            Dim r(2) As String
-            r(0) = ""
-            r(1) = ""
-            r(2) = ""
-            Dim res As String() = r
+            Dim res(2) As String
+            res(0) = ""
+            res(1) = ""
+            res(2) = ""
             If pTreeView.Rows.SelectedRows.Count = 0 Then Return res
 
             ' The search starts at the first selected row and walks down to the first leaf, so
