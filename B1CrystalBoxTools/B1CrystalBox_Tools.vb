@@ -1127,7 +1127,7 @@ Partial Public Class B1CrystalBox_Tools
             sWait.Close()
             If MsgBox("La base de paramétrage pour le planificateur de Crystal Report n'est pas créée." & vbCrLf & "Voulez-vous la créer ?", MsgBoxStyle.YesNo, "Installation de la base de paramétrage") = MsgBoxResult.Yes Then
                 Dim frm As New frmPlanifCnxSQL
-                Dim drsult As DialogResult = frm.ShowDialog
+                frm.ShowDialog()
                 If Not frm.CloseOK Then
                     MsgBox("Vous avez annulé la création de la base de paramétrage. La base de données ne s'est pas créée !", MsgBoxStyle.Critical)
                     Return Nothing
