@@ -874,32 +874,32 @@ Partial Public Class B1CrystalBox_Tools
         Try
             Dim rs As New ADODB.Recordset
             Dim sEmail As String
-            Dim s1, s2, s3 As Short
+            Dim iNotifE_Mail, iNotifE_MailCC, iNotifE_MailCCi As Short
             For i = 0 To pGrid.Rows.Count - 1
                 Dim r As DataGridViewRow = pGrid.Rows(i)
                 ' The grid layout differs by mode. With an export, the e-mail is in column 1 and
                 ' the three flags in columns 3 to 5. Without one, they are in columns 0 to 3.
                 If pExportCode > -1 Then
                     sEmail = r.Cells(1).Value
-                    s1 = r.Cells(3).Value
-                    s2 = r.Cells(4).Value
-                    s3 = r.Cells(5).Value
+                    iNotifE_Mail = r.Cells(3).Value
+                    iNotifE_MailCC = r.Cells(4).Value
+                    iNotifE_MailCCi = r.Cells(5).Value
 
                     ' The DELETE matches this export's row for the address only, so the rows
                     ' for this address under other exports are kept.
                     rs.Open("DELETE FROM ""CRUsers"" WHERE ""CRExportCode"" = " & pExportCode.ToString & " AND ""E_Mail"" = '" & Replace(sEmail, "'", "''") & "'", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
-                    rs.Open("INSERT INTO ""CRUsers""(""CRExportCode"", ""E_Mail"", ""NotifSAP"", ""NotifE_Mail"", ""NotifE_MailCC"", ""NotifE_MailCCi"") VALUES(" & pExportCode.ToString & ", '" & Replace(sEmail, "'", "''") & "', 0, " & s1 & " ," & s2 & " ," & s3 & ")", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+                    rs.Open("INSERT INTO ""CRUsers""(""CRExportCode"", ""E_Mail"", ""NotifSAP"", ""NotifE_Mail"", ""NotifE_MailCC"", ""NotifE_MailCCi"") VALUES(" & pExportCode.ToString & ", '" & Replace(sEmail, "'", "''") & "', 0, " & iNotifE_Mail & " ," & iNotifE_MailCC & " ," & iNotifE_MailCCi & ")", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 Else
                     Try
                         sEmail = r.Cells(0).Value
-                        s1 = r.Cells(1).Value
-                        s2 = r.Cells(2).Value
-                        s3 = r.Cells(3).Value
+                        iNotifE_Mail = r.Cells(1).Value
+                        iNotifE_MailCC = r.Cells(2).Value
+                        iNotifE_MailCCi = r.Cells(3).Value
 
                         ' DELETE then INSERT acts as an upsert keyed on the address, so saving the
                         ' same grid twice leaves one row per e-mail.
                         rs.Open("DELETE FROM ""ExternalEmails"" WHERE ""Email"" = '" & Replace(sEmail, "'", "''") & "'", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
-                        rs.Open("INSERT INTO ""ExternalEmails""(""Email"",""NotifE_Mail"",""NotifE_MailCC"",""NotifE_MailCCi"") VALUES('" & Replace(sEmail, "'", "''") & "'," & s1 & "," & s2 & "," & s3 & ")", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+                        rs.Open("INSERT INTO ""ExternalEmails""(""Email"",""NotifE_Mail"",""NotifE_MailCC"",""NotifE_MailCCi"") VALUES('" & Replace(sEmail, "'", "''") & "'," & iNotifE_Mail & "," & iNotifE_MailCC & "," & iNotifE_MailCCi & ")", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     Catch ex As Exception
                         If ex.Message.Contains("duplicate key value") Then
                             Throw New Exception("erreur d'enregistrement des email externes")
