@@ -750,11 +750,11 @@ Partial Public Class B1CrystalBox_Tools
                 ' Companies are cached by connection name for the life of the process. A company
                 ' whose Connect fails is never added, so the next call retries.
                 If DICnx.ContainsKey(CnxName) = False Then
-                    Dim t As SAPbobsCOM.Company = B1CrystalBox_Tools.GetGeneralSetting.DBItem(CnxName).GetDICompany()
-                    If t.Connected = False Then
-                        If t.Connect <> 0 Then Throw New Exception(t.GetLastErrorDescription)
+                    Dim oComp As SAPbobsCOM.Company = B1CrystalBox_Tools.GetGeneralSetting.DBItem(CnxName).GetDICompany()
+                    If oComp.Connected = False Then
+                        If oComp.Connect <> 0 Then Throw New Exception(oComp.GetLastErrorDescription)
                     End If
-                    DICnx.Add(CnxName, t)
+                    DICnx.Add(CnxName, oComp)
                 End If
                 Return DICnx.Item(CnxName)
             Else
