@@ -281,7 +281,7 @@ Partial Public Class B1CrystalBox_Tools
                     ' Index 3 matches "Chaque mois" in the Items order set by cbEachMode_DropDown.
                     ' Days 1 to 31 are offered whatever the month.
                     Select Case cb2.SelectedIndex
-                        Case 3 'Chaque mois
+                        Case clsPlanif.enPlanifEachMode.Month 'Chaque mois
                             For i = 1 To 31
                                 cb1.Items.Add(i.ToString)
                             Next
