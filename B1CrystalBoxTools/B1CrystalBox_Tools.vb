@@ -201,13 +201,12 @@ Partial Public Class B1CrystalBox_Tools
             req = "SELECT f.""Code"" FROM ""CRFiles"" f INNER JOIN ""Tasks"" t ON t.""Code"" = f.""TaskCode"" AND t.""Code"" = " & pTask.Code
             rs.Open(req, cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             Dim FileRPT As clsFileRPT = Nothing
-            Dim FileRPTCode As Integer = 0
             While Not rs.EOF()
                 FileRPT = New clsFileRPT(rs("Code").Value.ToString, cnADO, enExecMode.Win)
                 FileRPT.Load()
                 ' A non-empty task code is passed, so the copied file keeps its path without the "
                 ' (bis)" suffix.
-                FileRPTCode = DuplicationFileRPT(FileRPT, cnADO, TaskCode)
+                DuplicationFileRPT(FileRPT, cnADO, TaskCode)
                 rs.MoveNext()
             End While
             rs.Close()
@@ -314,7 +313,6 @@ Partial Public Class B1CrystalBox_Tools
 
 #Region "Plannification"
     Public Shared Function DuplicationPlanification(ByRef pPlanification As clsPlanif, ByRef cnADO As ADODB.Connection, Optional pTaskCode As String = "") As Integer
-        Dim rs As New ADODB.Recordset
         Try
             pPlanification.Load()
             Dim p As New clsPlanif("", cnADO, enExecMode.Win)
@@ -745,7 +743,6 @@ Partial Public Class B1CrystalBox_Tools
     'Connecte une Société dont le nom est passé en paramètre et crée un Recordset sur cette société. Le Recordset est retourné en paramètre
     Public Shared Function ConnectSBOWithCnxName(CnxName As String, ByRef cnADO As ADODB.Connection) As SAPbobsCOM.Company
         Try
-            Dim rs As New ADODB.Recordset
             If CnxName <> "" Then
                 ' Companies are cached by connection name for the life of the process. A company
                 ' whose Connect fails is never added, so the next call retries.
